@@ -52,7 +52,7 @@ Public Class clsDataAccess
     ''' a new filled DataSet. iReturnVal gets the rows affected or the rows filled.
     ''' </summary>
     Public Sub ExecSQL(ByVal sSQL_Cmd As String, _
-                      ByRef iReturnVal As Integer, _
+                      Optional ByRef iReturnVal As Integer = 0, _
                       Optional ByRef dsResults As DataSet = Nothing)
 
         Try

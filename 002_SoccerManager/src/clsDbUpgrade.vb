@@ -55,6 +55,37 @@ Public Class clsDbUpgrade
         End Try
     End Sub
 
+    ''' <summary>
+    ''' First start: makes the empty database file when it is missing, and its tables from
+    ''' SoccerLineups.sql (shipped beside the program) when they are missing. It runs before
+    ''' anything else opens the database.
+    ''' </summary>
+    Public Shared Sub CreateDbIfMissing()
+        Dim sDbFile As String
+        Dim sReturn As String = ""
+
+        Try
+            sDbFile = New clsUtilityLib().ImageStore() & "SoccerLineups.mdb"
+            If Not File.Exists(sDbFile) Then
+                CallByName(CreateObject("ADOX.Catalog"), "Create", CallType.Method, _
+                           "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDbFile & ";")
+            End If
+
+            Dim newDb As New clsDataAccess
+            Try
+                newDb.ExecScalarSQL("SELECT Count(*) FROM Teams", sReturn)
+            Catch
+                For Each sSQL As String In File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SoccerLineups.sql")).Split(";"c)
+                    If sSQL.Trim() <> "" Then newDb.ExecSQL(sSQL)
+                Next
+            End Try
+
+        Catch ex As Exception
+            Throw New Exception(Reflection.MethodInfo.GetCurrentMethod().DeclaringType.Name _
+                                & "." & Reflection.MethodInfo.GetCurrentMethod().Name & "->" & ex.Message, ex)
+        End Try
+    End Sub
+
 #End Region
 
 #Region "Private Methods"

@@ -29,7 +29,7 @@ Public Class clsNotify
             '-----------------------
             ' Show Error message
             '-----------------------
-            Dim e = New frmError()
+            Dim e = New ErrorDialog()
 
             ' When no error ID is given, Error_ID is set to -1 rather than to the empty string.
             e.Error_ID = IIf(sErrorID <> "", sErrorID, -1)

@@ -15,7 +15,7 @@ Public Class wndAddPractice
    Dim bIsInsert As Boolean = True
    Dim bPracticeSaved As Boolean = False
 
-   Dim WithEvents PrintDocument1 As New Drawing.Printing.PrintDocument
+   Dim WithEvents PrintDocument1 As New System.Drawing.Printing.PrintDocument
    Dim PrintPreviewDialog1 As New Windows.Forms.PrintPreviewDialog
    Private util As clsUtilityLib
 
@@ -175,7 +175,7 @@ Public Class wndAddPractice
    Private Sub PrintDocument1_PrintPage(sender As Object, e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
       Try
          Dim nTopOfPage As Integer = 25
-         Dim myFont As Drawing.Font = New Drawing.Font("Arial", 8, Drawing.FontStyle.Regular)
+         Dim myFont As System.Drawing.Font = New System.Drawing.Font("Arial", 8, System.Drawing.FontStyle.Regular)
          ' GetHeight returns a Single; assigning it to Integer rounds it to whole units.
          Dim nLineHeight As Integer = myFont.GetHeight(e.Graphics)
 
@@ -185,12 +185,12 @@ Public Class wndAddPractice
          e.Graphics.DrawString("Practice Date: " & util.FormatDate(dtpickPractice.SelectedDate), myFont, System.Drawing.Brushes.Black, 600, nTopOfPage)
 
          nTopOfPage = nTopOfPage + nLineHeight * 2
-         e.Graphics.DrawLine(Drawing.Pens.Black, 25, nTopOfPage, 800, nTopOfPage)
+         e.Graphics.DrawLine(System.Drawing.Pens.Black, 25, nTopOfPage, 800, nTopOfPage)
          nTopOfPage = nTopOfPage + nLineHeight * 1
          e.Graphics.DrawString(txtShortDesc.Text, myFont, System.Drawing.Brushes.Black, 25, nTopOfPage)
 
          nTopOfPage = nTopOfPage + nLineHeight * 2
-         e.Graphics.DrawLine(Drawing.Pens.Black, 25, nTopOfPage, 800, nTopOfPage)
+         e.Graphics.DrawLine(System.Drawing.Pens.Black, 25, nTopOfPage, 800, nTopOfPage)
          nTopOfPage = nTopOfPage + nLineHeight * 1
          e.Graphics.DrawString(txtPlan.Text, myFont, System.Drawing.Brushes.Black, 25, nTopOfPage)
 

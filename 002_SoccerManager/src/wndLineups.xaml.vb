@@ -98,6 +98,16 @@ Public Class wndLineups
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Shows the lineup of the break whose button was clicked and hides the other three.
+    ''' </summary>
+    Private Sub cmdBreak_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdBreak1.Click, cmdBreak2.Click, cmdBreak3.Click, cmdBreak4.Click
+        CtrlLineups1.Visibility = If(sender Is cmdBreak1, Windows.Visibility.Visible, Windows.Visibility.Hidden)
+        CtrlLineups2.Visibility = If(sender Is cmdBreak2, Windows.Visibility.Visible, Windows.Visibility.Hidden)
+        CtrlLineups3.Visibility = If(sender Is cmdBreak3, Windows.Visibility.Visible, Windows.Visibility.Hidden)
+        CtrlLineups4.Visibility = If(sender Is cmdBreak4, Windows.Visibility.Visible, Windows.Visibility.Hidden)
+    End Sub
+
     Private Function BuildPlayerGroupDataTable() As DataTable
         Try
             Dim myDtbl As New DataTable

@@ -111,6 +111,7 @@ Public Class wndMain
     Private Sub wndMain_Loaded(ByVal sender As System.Object, _
                                ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
+            clsDbUpgrade.CreateDbIfMissing()
             Dim updDb As New clsDbUpgrade
             team = New clsTeams
             season = New clsSeasons
@@ -507,8 +508,8 @@ Public Class wndMain
         iWon = (From myResults As clsGameRec In lstGames Where myResults.Our_Goals > myResults.Their_Goals Select myResults).Count
         iLost = (From myResults As clsGameRec In lstGames Where myResults.Our_Goals < myResults.Their_Goals Select myResults).Count
         iTied = lstGames.Count - iWon - iLost
-        Dim setWonLostText As New SetWonLostCallback(AddressOf SetWonLostText)
-        lblWon.Dispatcher.Invoke(setWonLostText, iWon, iLost, iTied)
+        Dim myWonLostCallback As New SetWonLostCallback(AddressOf SetWonLostText)
+        lblWon.Dispatcher.Invoke(myWonLostCallback, iWon, iLost, iTied)
     End Sub
     Private Sub SetWonLostText(ByVal iWon As Integer, ByVal iLost As Integer, ByVal iTied As Integer)
         lblWon.Content = iWon

@@ -187,7 +187,7 @@ Public Class wndPracticeDocs2
                 If InStr(sFileName, ".") > 0 Then
                     ' Keeps the text up to the first dot. For "passing.drill.pdf", InStr gives 8
                     ' and Left(…, 7) gives "passing".
-                    txtDocName.Text = Left(sFileName, InStr(sFileName, ".") - 1)
+                    txtDocName.Text = Strings.Left(sFileName, InStr(sFileName, ".") - 1)
                 Else
                     txtDocName.Text = sFileName
                 End If

@@ -93,7 +93,9 @@ Partial Public Class wndRptScoreAnalysis
     End Sub
 
     Private Sub bckgrndGetRptData_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bckgrndGetRptData.DoWork
-        CreateRpt()
+        ' CreateRpt reads and binds the window's controls, so it runs on the window's thread.
+        Dispatcher.Invoke(New Action(AddressOf CreateRpt))
+        bckgrndGetRptData.ReportProgress(100)
     End Sub
 
     Private Sub bckgrndGetRptData_ProgressChanged(ByVal sender As System.Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bckgrndGetRptData.ProgressChanged
@@ -138,8 +140,8 @@ Partial Public Class wndRptScoreAnalysis
                 ' While the box is checked, CreateRpt ignores the combo and covers all of the
                 ' team's seasons, so the combo is disabled.
                 cbSeasons.IsEnabled = False
-                lstSeasonTypes.IsEnabled = True
-                CreateRpt()
+                lstSeasonTypes.IsEnabled = False
+                bckgrndGetRptData.RunWorkerAsync()
             End If
         Catch ex As Exception
         End Try
@@ -163,7 +165,8 @@ Partial Public Class wndRptScoreAnalysis
         Try
             If bWindowLoaded Then
                 GetSelectedSeasonTypes()
-                CreateRpt()
+                lstSeasonTypes.IsEnabled = False
+                bckgrndGetRptData.RunWorkerAsync()
             End If
         Catch ex As Exception
 

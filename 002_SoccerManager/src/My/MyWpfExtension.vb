@@ -118,3 +118,17 @@ Namespace My
     End Module
 
 End Namespace
+
+Partial Class Application
+
+    ''' <summary>
+    ''' Product name, version and the like of this program, for My.Application.Info.
+    ''' </summary>
+    Friend ReadOnly Property Info() As Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+        <System.Diagnostics.DebuggerHidden()>
+        Get
+            Return New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly())
+        End Get
+    End Property
+
+End Class
