@@ -1006,6 +1006,9 @@ Public Class wndMain
                 addSeasonWindow.ShowDialog()
                 If addSeasonWindow.Season_Saved Then
                     FillTeamSeasonMenu()
+                    ' A deleted season is no longer in the menu: the first season is shown instead.
+                    If Not lstTeams.Any(Function(t) t.Seasons.Any(Function(s) s.Season_ID = mySeason.Season_ID)) _
+                        AndAlso lstTeams(0).Seasons.Count > 0 Then mySeason = lstTeams(0).Seasons(0)
                     NewSeasonSelected()
                 End If
                 addSeasonWindow = Nothing
