@@ -259,8 +259,8 @@ Public Class wndAddPractice
 
       Try
          ' Indent every line of the drill under its name. For example, "Pass" & vbCrLf & "Shoot"
-         ' becomes vbTab & "Pass" & vbCrLf & vbTab & "Shoot". Setting Text from code raises no
-         ' KeyDown, so this alone does not flip the record to Modified.
+         ' becomes vbTab & "Pass" & vbCrLf & vbTab & "Shoot". The Text binding hands the new text
+         ' to Plan at once, which marks the record Modified, so Save stores it.
          sDrill = vbTab & sDrill.Replace(vbCrLf, vbCrLf & vbTab)
          txtPlan.Text = txtPlan.Text & sDrillName & vbCrLf & sDrill & vbCrLf
 
