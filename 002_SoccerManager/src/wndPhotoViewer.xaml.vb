@@ -294,9 +294,9 @@ Class wndPhotoViewer
                     If fi.Name.Contains(".jpg") Or fi.Name.Contains(".JPG") Then
                         ' The season folder is created on the first import into it.
                         If My.Computer.FileSystem.DirectoryExists(sCurrentFolder) = False Then My.Computer.FileSystem.CreateDirectory(sCurrentFolder)
-                        ' The slider value is turned into 1 minus itself, so a slider at 0.25
-                        ' passes 0.75 to ResizeAndCopy.
-                        ResizeAndCopy(file, sCurrentFolder & "\" & fi.Name, 1 - resizeSlider.Value)
+                        ' The slider (0 to 90 %) is the fraction removed, as ResizeAndCopy takes
+                        ' it; at 0 the picture keeps its size.
+                        ResizeAndCopy(file, sCurrentFolder & "\" & fi.Name, resizeSlider.Value)
                     End If
                 Next
             End If

@@ -178,8 +178,8 @@ Partial Public Class wndRichTextRpt
                 linTextBlock.HorizontalAlignment = Windows.HorizontalAlignment.Left
                 linTextBlock.Text = lineText
                 ' Width is estimated at 15 units per character, so "Season" gets 90. An empty
-                ' value gets width 0, and a Nothing value throws here.
-                linTextBlock.Width = lineText.Length * 15
+                ' value gets width 0, and so does Nothing (a season without a description).
+                linTextBlock.Width = Len(lineText) * 15
                 Grid.SetRow(linTextBlock, iRow)
                 Grid.SetColumn(linTextBlock, iColNum)
                 myGrid.Children.Add(linTextBlock)

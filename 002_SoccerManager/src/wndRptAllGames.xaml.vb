@@ -66,6 +66,8 @@ Public Class wndRptAllGames
 
             'Load the types of seasons for the team
             Call LoadSeasonTypes()
+            ' Selecting the types builds the report; a team whose seasons have no type selects none.
+            If Me.lstSeasonTypes.SelectedItems.Count = 0 Then Call CreateRpt()
 
             'Set a boolean used for relaoding the report
             bWindowLoaded = True

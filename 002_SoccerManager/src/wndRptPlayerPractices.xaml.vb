@@ -32,6 +32,8 @@ Partial Public Class wndRptPlayerPractices
             lblTeam.Content = myTeam.Team_Name
             SetupWindow()
             LoadSeasonTypes()
+            ' Selecting the types builds the report; a team whose seasons have no type selects none.
+            If lstSeasonTypes.SelectedItems.Count = 0 AndAlso myPlayer IsNot Nothing Then CreateRpt()
             bWindowLoaded = True
         Catch ex As Exception
             Dim handler As New clsErrorHandler
