@@ -1,5 +1,7 @@
 // Stand-in (tests on .NET 10 only) for My.Computer's types of the .NET Framework Visual Basic runtime:
 // the members the program's data classes call, handed on to Microsoft.VisualBasic.FileIO.FileSystem.
+// With them the data classes' methods that name My.Computer can be compiled and run; the steps that
+// really reach My.Computer still need WPF (the program's My module also holds My.Windows).
 using System.Collections.ObjectModel;
 using System.IO;
 using VbFileSystem = Microsoft.VisualBasic.FileIO.FileSystem;
@@ -34,20 +36,5 @@ namespace Microsoft.VisualBasic.MyServices
         public ReadOnlyCollection<string> GetFiles(string directory) => VbFileSystem.GetFiles(directory);
 
         public void WriteAllText(string file, string text, bool append) => VbFileSystem.WriteAllText(file, text, append);
-    }
-}
-
-// The program's My module holds providers of these two; nothing here calls them.
-namespace Microsoft.VisualBasic.ApplicationServices
-{
-    public class User
-    {
-    }
-}
-
-namespace Microsoft.VisualBasic.Logging
-{
-    public class Log
-    {
     }
 }

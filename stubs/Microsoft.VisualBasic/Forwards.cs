@@ -3,7 +3,7 @@
 // lacks My.Computer's types (they live in the Windows-only Microsoft.VisualBasic.Forms), so a method
 // that names My.Computer could not even start. The tests' host takes this assembly, as its version is
 // higher: every type .NET 10's own Microsoft.VisualBasic holds is handed on to Microsoft.VisualBasic.Core,
-// and Devices.cs adds what the program's My module and data classes use. (C#, since Visual Basic cannot
+// and Devices.cs adds the My.Computer types the data classes name. (C#, since Visual Basic cannot
 // write type forwards.)
 using System.Runtime.CompilerServices;
 

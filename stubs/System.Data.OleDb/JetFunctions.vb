@@ -13,14 +13,7 @@ Namespace System.Data.OleDb
 
         ''' <summary>Jet function name (upper case) to the SQLite function that does it.</summary>
         Public ReadOnly FunctionMap As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
-            {"FORMAT", "jet_format"}, {"NOW", "jet_now"}, {"DATE", "jet_date"}, {"TIME", "jet_time"},
-            {"YEAR", "jet_year"}, {"MONTH", "jet_month"}, {"DAY", "jet_day"}, {"HOUR", "jet_hour"},
-            {"MINUTE", "jet_minute"}, {"SECOND", "jet_second"}, {"WEEKDAY", "jet_weekday"},
-            {"DATEVALUE", "jet_datevalue"}, {"CDATE", "jet_cdate"}, {"LEN", "jet_len"},
-            {"LEFT", "jet_left"}, {"RIGHT", "jet_right"}, {"MID", "jet_mid"}, {"INSTR", "jet_instr"},
-            {"UCASE", "upper"}, {"LCASE", "lower"}, {"CSTR", "jet_cstr"}, {"CINT", "jet_cint"},
-            {"CLNG", "jet_clng"}, {"CDBL", "jet_cdbl"}, {"CBOOL", "jet_cbool"}, {"INT", "jet_int"},
-            {"FIX", "jet_fix"}, {"VAL", "jet_val"}, {"ISNULL", "jet_isnull"}, {"IIF", "jet_iif"}}
+            {"FORMAT", "jet_format"}, {"NOW", "jet_now"}, {"IIF", "jet_iif"}}
 
         Private Function Arg(a As Object(), i As Integer) As Object
             If a Is Nothing OrElse i >= a.Length Then Return DBNull.Value
@@ -33,18 +26,6 @@ Namespace System.Data.OleDb
 
         Private Function Mismatch() As Exception
             Return New InvalidOperationException("Data type mismatch in criteria expression.")
-        End Function
-
-        Private Function NeedDate(v As Object) As DateTime
-            Dim d As DateTime
-            If Not JetValues.TryGetDate(v, d) Then Throw Mismatch()
-            Return d
-        End Function
-
-        Private Function NeedNumber(v As Object) As Double
-            Dim n As Object = Nothing
-            If Not JetValues.TryGetNumber(v, n) Then Throw Mismatch()
-            Return Convert.ToDouble(n, JetValues.Inv)
         End Function
 
         Private Sub Reg(cn As SqliteConnection, name As String, f As Func(Of Object(), Object), deterministic As Boolean)
@@ -63,54 +44,11 @@ Namespace System.Data.OleDb
 
             ' dates
             Reg(cn, "jet_now", Function(a) JetValues.DateToStore(TruncSeconds(DateTime.Now)), False)
-            Reg(cn, "jet_date", Function(a) JetValues.DateToStore(DateTime.Today), False)
-            Reg(cn, "jet_time", Function(a) JetValues.DateToStore(JetValues.DayZero.Add(TruncSeconds(DateTime.Now).TimeOfDay)), False)
             Reg(cn, "jet_format", Function(a) JetValues.VbFormat(Arg(a, 0), If(IsNull(Arg(a, 1)), "", JetValues.ToJetString(Arg(a, 1)))), True)
-            Reg(cn, "jet_year", Function(a) DatePart(a, Function(d) d.Year), True)
-            Reg(cn, "jet_month", Function(a) DatePart(a, Function(d) d.Month), True)
-            Reg(cn, "jet_day", Function(a) DatePart(a, Function(d) d.Day), True)
-            Reg(cn, "jet_hour", Function(a) DatePart(a, Function(d) d.Hour), True)
-            Reg(cn, "jet_minute", Function(a) DatePart(a, Function(d) d.Minute), True)
-            Reg(cn, "jet_second", Function(a) DatePart(a, Function(d) d.Second), True)
-            Reg(cn, "jet_weekday", Function(a) DatePart(a, Function(d) CInt(d.DayOfWeek) + 1), True)
-            Reg(cn, "jet_datevalue", Function(a) If(IsNull(Arg(a, 0)), DBNull.Value, CObj(JetValues.DateToStore(NeedDate(Arg(a, 0)).Date))), True)
-            Reg(cn, "jet_cdate", Function(a) If(IsNull(Arg(a, 0)), DBNull.Value, CObj(JetValues.DateToStore(NeedDate(Arg(a, 0))))), True)
-
-            ' text
-            Reg(cn, "jet_len", Function(a) If(IsNull(Arg(a, 0)), DBNull.Value, CObj(CLng(JetValues.ToJetString(Arg(a, 0)).Length))), True)
-            Reg(cn, "jet_left", AddressOf JetLeft, True)
-            Reg(cn, "jet_right", AddressOf JetRight, True)
-            Reg(cn, "jet_mid", AddressOf JetMid, True)
-            Reg(cn, "jet_instr", AddressOf JetInStr, True)
-            Reg(cn, "jet_cstr", Function(a) If(IsNull(Arg(a, 0)), DBNull.Value, CObj(JetValues.ToJetString(Arg(a, 0)))), True)
-
-            ' numbers
-            Reg(cn, "jet_cint", Function(a) If(IsNull(Arg(a, 0)), DBNull.Value, CObj(CLng(CShort(Math.Round(NeedNumber(Arg(a, 0)), MidpointRounding.ToEven))))), True)
-            Reg(cn, "jet_clng", Function(a) If(IsNull(Arg(a, 0)), DBNull.Value, CObj(CLng(CInt(Math.Round(NeedNumber(Arg(a, 0)), MidpointRounding.ToEven))))), True)
-            Reg(cn, "jet_cdbl", Function(a) If(IsNull(Arg(a, 0)), DBNull.Value, CObj(NeedNumber(Arg(a, 0)))), True)
-            Reg(cn, "jet_cbool", Function(a) If(IsNull(Arg(a, 0)), DBNull.Value, JetYesNo(a)), True)
-            Reg(cn, "jet_int", Function(a) WholeNumber(Arg(a, 0), Function(x) Math.Floor(x)), True)
-            Reg(cn, "jet_fix", Function(a) WholeNumber(Arg(a, 0), Function(x) Math.Truncate(x)), True)
-            Reg(cn, "jet_val", AddressOf JetVal, True)
-            Reg(cn, "jet_isnull", Function(a) CObj(If(IsNull(Arg(a, 0)), -1L, 0L)), True)
         End Sub
 
         Private Function TruncSeconds(d As DateTime) As DateTime
             Return New DateTime(d.Year, d.Month, d.Day, d.Hour, d.Minute, d.Second, d.Kind)
-        End Function
-
-        Private Function DatePart(a As Object(), f As Func(Of DateTime, Integer)) As Object
-            Dim v = Arg(a, 0)
-            If IsNull(v) Then Return DBNull.Value
-            Return CLng(f(NeedDate(v)))
-        End Function
-
-        Private Function WholeNumber(v As Object, f As Func(Of Double, Double)) As Object
-            If IsNull(v) Then Return DBNull.Value
-            If TypeOf v Is Long Then Return v
-            Dim x = f(NeedNumber(v))
-            If Math.Abs(x) < 9.0E+18 Then Return CLng(x)
-            Return x
         End Function
 
         ''' <summary>Jet's "+": numbers add, texts join, a date plus a number moves by days, Null gives Null.</summary>
@@ -210,79 +148,6 @@ Namespace System.Data.OleDb
             Dim n As Object = Nothing
             If Not JetValues.TryGetNumber(v, n) Then Throw Mismatch()
             Return If(Convert.ToDouble(n, JetValues.Inv) <> 0, -1L, 0L)
-        End Function
-
-        Private Function JetLeft(a As Object()) As Object
-            Dim v = Arg(a, 0)
-            If IsNull(v) Then Return DBNull.Value
-            Dim s = JetValues.ToJetString(v)
-            Dim n = CInt(NeedNumber(Arg(a, 1)))
-            If n < 0 Then Throw New InvalidOperationException("Invalid procedure call.")
-            Return s.Substring(0, Math.Min(n, s.Length))
-        End Function
-
-        Private Function JetRight(a As Object()) As Object
-            Dim v = Arg(a, 0)
-            If IsNull(v) Then Return DBNull.Value
-            Dim s = JetValues.ToJetString(v)
-            Dim n = CInt(NeedNumber(Arg(a, 1)))
-            If n < 0 Then Throw New InvalidOperationException("Invalid procedure call.")
-            Return s.Substring(s.Length - Math.Min(n, s.Length))
-        End Function
-
-        Private Function JetMid(a As Object()) As Object
-            Dim v = Arg(a, 0)
-            If IsNull(v) Then Return DBNull.Value
-            Dim s = JetValues.ToJetString(v)
-            Dim start = CInt(NeedNumber(Arg(a, 1)))
-            If start < 1 Then Throw New InvalidOperationException("Invalid procedure call.")
-            If start > s.Length Then Return ""
-            Dim rest = s.Substring(start - 1)
-            If a.Length > 2 AndAlso Not IsNull(Arg(a, 2)) Then
-                Dim n = CInt(NeedNumber(Arg(a, 2)))
-                If n < 0 Then Throw New InvalidOperationException("Invalid procedure call.")
-                Return rest.Substring(0, Math.Min(n, rest.Length))
-            End If
-            Return rest
-        End Function
-
-        Private Function JetInStr(a As Object()) As Object
-            Dim start = 1
-            Dim i = 0
-            If a.Length >= 3 Then
-                If IsNull(Arg(a, 0)) Then Return DBNull.Value
-                start = CInt(NeedNumber(Arg(a, 0)))
-                i = 1
-            End If
-            Dim s1 = Arg(a, i), s2 = Arg(a, i + 1)
-            If IsNull(s1) OrElse IsNull(s2) Then Return DBNull.Value
-            Dim t1 = JetValues.ToJetString(s1), t2 = JetValues.ToJetString(s2)
-            If start > t1.Length Then Return 0L
-            Return CLng(t1.IndexOf(t2, start - 1, StringComparison.OrdinalIgnoreCase) + 1)
-        End Function
-
-        Private Function JetVal(a As Object()) As Object
-            Dim v = Arg(a, 0)
-            If IsNull(v) Then Throw New InvalidOperationException("Invalid use of Null.")
-            If JetValues.IsNumber(v) Then Return v
-            Dim s = JetValues.ToJetString(v).Replace(" ", "").Replace(vbTab, "")
-            Dim j = 0
-            If j < s.Length AndAlso (s(j) = "-"c OrElse s(j) = "+"c) Then j += 1
-            While j < s.Length AndAlso Char.IsDigit(s(j))
-                j += 1
-            End While
-            If j < s.Length AndAlso s(j) = "."c Then
-                j += 1
-                While j < s.Length AndAlso Char.IsDigit(s(j))
-                    j += 1
-                End While
-            End If
-            Dim d As Double
-            If Double.TryParse(s.Substring(0, j), NumberStyles.Float, JetValues.Inv, d) Then
-                If d = Math.Floor(d) AndAlso Math.Abs(d) < 9.0E+18 Then Return CLng(d)
-                Return d
-            End If
-            Return 0L
         End Function
 
     End Module
