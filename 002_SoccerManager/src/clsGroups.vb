@@ -27,7 +27,10 @@ Public Class clsGroups
 
             db.ExecSQL(sSQL, iRetVal)
             ' Reached only if ExecSQL did not throw, so a failed insert leaves the row marked
-            ' unsaved.
+            ' unsaved. The new row's ID (the highest) lets a later Save in the same window update it.
+            Dim sNewID As String = ""
+            db.ExecScalarSQL("SELECT MAX(Group_ID) FROM Groups", sNewID)
+            myGroup.Group_ID = CInt(sNewID)
             myGroup.EntityState = clsDirtyDog.EntityStateEnum.Unchanged
             myGroup.RowHeaderPropChange()
 

@@ -491,7 +491,8 @@ Public Class clsPlayers
             ' season.
             curPlayers = GetPlayersForSeasonID(iOldSeasonID)
             For Each oPlayer In curPlayers
-                AddPlayerToSeason(iNewSeasonID, oPlayer.Player_ID, oPlayer.Uniform_Number)
+                ' No number (Nothing) goes on as -1, which AddPlayerToSeason stores as NULL, not 0.
+                AddPlayerToSeason(iNewSeasonID, oPlayer.Player_ID, If(oPlayer.Uniform_Number, "-1"))
             Next
 
             Return curPlayers.Count

@@ -115,8 +115,12 @@ Public Class clsResultFields
 
             db.ExecSQL(sSQL, iNumRows, Nothing)
             ' The record becomes Unchanged only when a row was actually inserted. Otherwise it
-            ' stays dirty and its row header stays green.
+            ' stays dirty and its row header stays green. The new row's ID (the highest, as in the
+            ' other Add methods) lets a later Save in the same window update the row, not add it again.
             If iNumRows > 0 Then
+                Dim sNewID As String = ""
+                db.ExecScalarSQL("SELECT MAX(Field_ID) FROM Result_Field_Def", sNewID)
+                rec.Field_ID = CInt(sNewID)
                 rec.EntityState = clsDirtyDog.EntityStateEnum.Unchanged
                 rec.RowHeaderPropChange()
             End If

@@ -221,13 +221,14 @@ Public Class clsSeasonType
 
   ''' <summary>
   ''' One past the current maximum, e.g. a highest Sort_Order of 4 gives 5. The scalar text is
-  ''' parsed as Double before converting to Integer.
+  ''' parsed as Double before converting to Integer. An empty table (MAX gives NULL) gives 1.
   ''' </summary>
   Public Function GetNextSortVal() As Integer
     Try
       Dim sResults As String = ""
       Dim sSQL As String = "SELECT MAX(Sort_Order) FROM Season_Types"
       db.ExecScalarSQL(sSQL, sResults)
+      If sResults = "" Then Return 1
       Return CInt(CDbl(sResults) + 1)
     Catch excp As Exception
       Throw New Exception(System.Reflection.MethodInfo.GetCurrentMethod().DeclaringType.Name + "." + System.Reflection.MethodInfo.GetCurrentMethod().Name + _

@@ -314,7 +314,7 @@ Public Class wndAddAgeGroup
 
                     ' Dirty rows whose name is blank after trimming are neither updated nor added
                     ' and are not counted.
-                    If newsec.Age_Group.Trim <> "" Then
+                    If Trim(newsec.Age_Group) <> "" Then
 
                         ' A positive ID means the row already exists and is updated; any other ID
                         ' means the row is added.

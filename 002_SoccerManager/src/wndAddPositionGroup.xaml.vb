@@ -149,7 +149,7 @@ Public Class wndAddPositionGroup
             If dirtyRecs.Count > 0 Then
                 For Each rec As clsGroupRec In dirtyRecs
                     ' Rows with a blank or all-space name are skipped and not counted.
-                    If rec.Group_Name.Trim() <> "" Then
+                    If Trim(rec.Group_Name) <> "" Then
                         ' A positive ID means the row already exists and is updated. Any other ID
                         ' is inserted as new.
                         If rec.Group_ID > 0 Then

@@ -516,7 +516,7 @@ Partial Public Class wndAddResultField
                 For Each recModifiedLeague As clsResultFieldsRec In modrecsOur
 
                     ' only save records if the text has been entered into the field
-                    If recModifiedLeague.Field_Name.Trim <> "" Then
+                    If Trim(recModifiedLeague.Field_Name) <> "" Then
 
                         ' A Field_ID above zero means the row already has an ID and is updated.
                         ' Zero or less means it is inserted, which includes the blank rows added
@@ -551,7 +551,7 @@ Partial Public Class wndAddResultField
                 For Each recModifiedLeague As clsResultFieldsRec In modrecsTheir
 
                     ' only save records if the text has been entered into the field
-                    If recModifiedLeague.Field_Name.Trim <> "" Then
+                    If Trim(recModifiedLeague.Field_Name) <> "" Then
 
                         If recModifiedLeague.Field_ID > 0 Then
 

@@ -249,7 +249,8 @@ Public Class wndAddSeason
                     ' anything else stores 2, matching the edit setup, which shows Quarters only
                     ' for 4.
                     mySeason.Number_Of_Breaks = IIf(cbNumBreaks.Text = "Quarters", 4, 2)
-                    mySeason.Break_Time = txtBreakTime.Text
+                    ' Val: an empty break-minutes box (no break time) gives 0, as the edit setup shows it.
+                    mySeason.Break_Time = Val(txtBreakTime.Text)
                     mySeason.Season_Description = txtSeasonDesc.Text
                     mySeason.Season_Type_ID = cbSeasonType.SelectedValue
                     ' The picture path is relative to the image store and is built from the names.
@@ -266,7 +267,7 @@ Public Class wndAddSeason
                     mySeason.Season_Description = txtSeasonDesc.Text
                     mySeason.Max_Players_On_Field = txtMaxPlayers.Text
                     mySeason.Number_Of_Breaks = IIf(cbNumBreaks.Text = "Quarters", 4, 2)
-                    mySeason.Break_Time = txtBreakTime.Text
+                    mySeason.Break_Time = Val(txtBreakTime.Text)
                     mySeason.Season_Type_ID = cbSeasonType.SelectedValue
                     'Check to see if an image has been added.  If so rename it else
                     'leave the same (may or may not have been previously setup).

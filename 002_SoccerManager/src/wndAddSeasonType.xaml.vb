@@ -133,7 +133,7 @@ Public Class wndAddSeasonType
             If dgCntLines.Count > 0 Then
                 For Each oRec In dgCntLines
                     ' Rows with a blank or whitespace-only name are skipped and not counted.
-                    If oRec.Season_Type.Trim() <> "" Then
+                    If Trim(oRec.Season_Type) <> "" Then
                         ' An ID above zero marks a stored record. Zero or less means a new row.
                         If oRec.Season_Type_ID > 0 Then
                             'this is an update

@@ -150,6 +150,8 @@ Public Class wndMain
             ' finds index 0 selected and starts the stats workers directly.
             SetupFieldComboBoxes()
             If lstTeams.Count > 0 Then
+                ' The first team, so that Add Season adds to it while it has no season yet.
+                myTeam = lstTeams(0)
                 If lstTeams(0).Seasons.Count > 0 Then
                     mySeason = lstTeams(0).Seasons(0)
                     NewSeasonSelected()
@@ -1006,9 +1008,11 @@ Public Class wndMain
                 addSeasonWindow.ShowDialog()
                 If addSeasonWindow.Season_Saved Then
                     FillTeamSeasonMenu()
-                    ' A deleted season is no longer in the menu: the first season is shown instead.
-                    If Not lstTeams.Any(Function(t) t.Seasons.Any(Function(s) s.Season_ID = mySeason.Season_ID)) _
-                        AndAlso lstTeams(0).Seasons.Count > 0 Then mySeason = lstTeams(0).Seasons(0)
+                    ' A deleted season is no longer in the menu: the menu's first season is shown
+                    ' instead, or, with none left, an empty season (ID 0) of the same team.
+                    If Not lstTeams.Any(Function(t) t.Seasons.Any(Function(s) s.Season_ID = mySeason.Season_ID)) Then _
+                        mySeason = If(lstTeams.SelectMany(Function(t) t.Seasons).FirstOrDefault(),
+                                      New clsSeasonRec With {.Team_ID = mySeason.Team_ID, .Team_Name = mySeason.Team_Name})
                     NewSeasonSelected()
                 End If
                 addSeasonWindow = Nothing

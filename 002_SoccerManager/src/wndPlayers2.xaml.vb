@@ -206,9 +206,9 @@ Public Class wndPlayers2
                     newPlayer = Me.dgPlayers.SelectedItem
 
                     player.UpdatePlayer(newPlayer)
-                    ' CInt throws if the jersey text bound to this record is not numeric. The
-                    ' catch block then reports it, and the season row is not updated.
-                    player.UpdatePlayerInSeason(newPlayer.Season_ID, newPlayer.Player_ID, CInt(newPlayer.Uniform_Number))
+                    ' As in FillPlayerClass, a jersey text that is not a number (none, or cleared)
+                    ' is stored as no number (-1 gives NULL).
+                    player.UpdatePlayerInSeason(newPlayer.Season_ID, newPlayer.Player_ID, If(IsNumeric(newPlayer.Uniform_Number), CInt(newPlayer.Uniform_Number), -1))
 
                 End If
             Else

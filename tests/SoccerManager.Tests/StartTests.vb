@@ -78,7 +78,8 @@ Public Class StartTests
         Dim iFirst As Integer = handler.InsertError("wndMain.Loaded->first")
         Dim iSecond As Integer = handler.InsertError("clsGames.AddGame->it's broken")
         Assert.Equal(iFirst + 1, iSecond)
-        Assert.Equal("clsGames.AddGame->it's broken", Scalar("SELECT Error_Text FROM Error_Log WHERE Error_ID = " & iSecond))
+        Assert.Equal(CStr(iSecond), Scalar("SELECT MAX(Error_ID) FROM Error_Log"))
+        Assert.Equal("clsGames.AddGame->it's broken", Scalar("SELECT Error_Text FROM Error_Log WHERE Error_ID = (SELECT MAX(Error_ID) FROM Error_Log)"))
     End Sub
 
 End Class
