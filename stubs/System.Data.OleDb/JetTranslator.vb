@@ -50,7 +50,6 @@ Namespace System.Data.OleDb
         Public NotNull As Boolean
         Public ColumnPk As Boolean
         Public Unique As Boolean
-        Public DefaultSql As String
     End Class
 
     Friend NotInheritable Class JetTranslator
@@ -368,40 +367,19 @@ Namespace System.Data.OleDb
         Private Sub TranslateDdl(items As List(Of SqlItem), res As JetTranslation)
             Dim first = items(0)
             If first.IsWord("CREATE") Then
-                Dim idx = 1
-                Dim unique = False
-                If idx < items.Count AndAlso items(idx).IsWord("UNIQUE") Then unique = True : idx += 1
-                If idx >= items.Count Then Throw JetErrors.Make("Syntax error in CREATE TABLE statement.")
-                If items(idx).IsWord("TABLE") AndAlso Not unique Then
-                    CreateTable(items, idx + 1, res)
-                ElseIf items(idx).IsWord("INDEX") Then
-                    CreateIndex(items, idx + 1, unique, res)
-                ElseIf items(idx).IsWord("VIEW") AndAlso Not unique AndAlso idx + 2 < items.Count AndAlso items(idx + 2).IsWord("AS") Then
-                    Dim body = items.GetRange(idx + 3, items.Count - idx - 3)
-                    SubstituteAliases(body)
-                    res.Statements.Add("CREATE VIEW " & SqlText.QuoteName(items(idx + 1).Name) & " AS " & SqlText.Write(Process(body)))
-                Else
-                    Throw JetErrors.Make("Syntax error in CREATE TABLE statement.")
-                End If
+                If items.Count < 2 OrElse Not items(1).IsWord("TABLE") Then Throw JetErrors.Make("Syntax error in CREATE TABLE statement.")
+                CreateTable(items, 2, res)
             ElseIf first.IsWord("ALTER") Then
                 AlterTable(items, res)
             Else
-                ' DROP TABLE t / DROP INDEX i ON t / DROP VIEW v
-                If items.Count >= 3 AndAlso items(1).IsWord("TABLE") AndAlso items.Count = 3 Then
+                ' DROP TABLE t
+                If items.Count = 3 AndAlso items(1).IsWord("TABLE") Then
                     res.Statements.Add("DROP TABLE " & SqlText.QuoteName(items(2).Name))
-                ElseIf items.Count = 5 AndAlso items(1).IsWord("INDEX") AndAlso items(3).IsWord("ON") Then
-                    res.Statements.Add("DROP INDEX " & SqlText.QuoteName(IndexName(items(4).Name, items(2).Name)))
-                ElseIf items.Count = 3 AndAlso items(1).IsWord("VIEW") Then
-                    res.Statements.Add("DROP VIEW " & SqlText.QuoteName(items(2).Name))
                 Else
                     Throw JetErrors.Make("Syntax error in DROP TABLE or DROP INDEX.")
                 End If
             End If
         End Sub
-
-        Private Shared Function IndexName(table As String, index As String) As String
-            Return "jetidx_" & table & "_" & index
-        End Function
 
         Private Shared Function NamesOf(g As SqlItem) As List(Of String)
             If g Is Nothing OrElse g.Kind <> SqlKind.Group Then Throw JetErrors.Make("Syntax error in CONSTRAINT clause.")
@@ -546,31 +524,11 @@ Namespace System.Data.OleDb
                     While k < def.Count AndAlso Not Array.Exists(constraintWords, Function(x) def(k).IsWord(x) AndAlso Not def(k).IsWord("REFERENCES"))
                         k += 1
                     End While
-                ElseIf w.IsWord("DEFAULT") Then
-                    k += 1
-                    Dim d As New List(Of SqlItem)
-                    While k < def.Count AndAlso Not Array.Exists(constraintWords, Function(x) def(k).IsWord(x))
-                        d.Add(def(k))
-                        k += 1
-                    End While
-                    c.DefaultSql = DefaultSql(d)
                 Else
                     Throw FieldSyntax()
                 End If
             End While
             Return c
-        End Function
-
-        Private Function DefaultSql(d As List(Of SqlItem)) As String
-            If d.Count = 0 Then Throw FieldSyntax()
-            If d(0).IsWord("Now") OrElse d(0).IsWord("Date") OrElse d(0).IsWord("Time") Then
-                Select Case d(0).Text.ToUpperInvariant()
-                    Case "NOW" : Return "(strftime('%Y-%m-%d %H:%M:%S','now','localtime'))"
-                    Case "DATE" : Return "(strftime('%Y-%m-%d 00:00:00','now','localtime'))"
-                    Case Else : Return "(strftime('1899-12-30 %H:%M:%S','now','localtime'))"
-                End Select
-            End If
-            Return "(" & SqlText.Write(Process(d)) & ")"
         End Function
 
         ''' <summary>One column as SQLite DDL. The declared type names are chosen so that the reader can tell
@@ -596,15 +554,13 @@ Namespace System.Data.OleDb
             End Select
             If Not isCounterPk Then
                 Dim notNull = c.NotNull OrElse inTablePk OrElse c.ColumnPk
-                If forAlter AndAlso notNull AndAlso c.DefaultSql Is Nothing Then notNull = False ' SQLite cannot add it
+                If forAlter Then notNull = False ' SQLite cannot add it
                 If notNull Then sb.Append(" NOT NULL")
                 If c.ColumnPk AndAlso Not forAlter Then sb.Append(" PRIMARY KEY")
                 If c.Unique AndAlso Not forAlter Then sb.Append(" UNIQUE")
             End If
             If c.Type = JetType.Text OrElse c.Type = JetType.Memo Then sb.Append(" COLLATE NOCASE")
-            If c.DefaultSql IsNot Nothing Then
-                sb.Append(" DEFAULT ").Append(c.DefaultSql)
-            ElseIf c.Type = JetType.Bool Then
+            If c.Type = JetType.Bool Then
                 sb.Append(" DEFAULT 0")
             End If
             Dim typeCheck = SqlText.QuoteName("jet_type_" & c.Name)
@@ -625,20 +581,6 @@ Namespace System.Data.OleDb
             Return sb.ToString()
         End Function
 
-        Private Sub CreateIndex(items As List(Of SqlItem), idx As Integer, unique As Boolean, res As JetTranslation)
-            ' CREATE [UNIQUE] INDEX name ON table (cols) [WITH PRIMARY | DISALLOW NULL | IGNORE NULL]
-            If idx + 3 >= items.Count OrElse Not items(idx + 1).IsWord("ON") OrElse items(idx + 3).Kind <> SqlKind.Group Then
-                Throw JetErrors.Make("Syntax error in CREATE INDEX statement.")
-            End If
-            Dim name = items(idx).Name
-            Dim table = items(idx + 2).Name
-            For k = idx + 4 To items.Count - 1
-                If items(k).IsWord("PRIMARY") Then unique = True
-            Next
-            res.Statements.Add("CREATE " & If(unique, "UNIQUE ", "") & "INDEX " & SqlText.QuoteName(IndexName(table, name)) &
-                               " ON " & SqlText.QuoteName(table) & " (" & SqlText.Write(items(idx + 3).Children) & ")")
-        End Sub
-
         Private Sub AlterTable(items As List(Of SqlItem), res As JetTranslation)
             If items.Count < 5 OrElse Not items(1).IsWord("TABLE") OrElse items(2).Kind <> SqlKind.Word Then
                 Throw JetErrors.Make("Syntax error in ALTER TABLE statement.")
@@ -654,31 +596,10 @@ Namespace System.Data.OleDb
             If action.IsWord("ADD") Then
                 If items(k).IsWord("COLUMN") Then k += 1
                 If k >= items.Count Then Throw JetErrors.Make("Syntax error in ALTER TABLE statement.")
-                Dim cname As String = Nothing
-                If items(k).IsWord("CONSTRAINT") AndAlso k + 1 < items.Count Then
-                    cname = items(k + 1).Name
-                    k += 2
-                End If
-                If k < items.Count AndAlso (items(k).IsWord("PRIMARY") OrElse items(k).IsWord("UNIQUE")) Then
-                    Dim g = If(items(k).IsWord("PRIMARY"), If(k + 2 < items.Count, items(k + 2), Nothing), If(k + 1 < items.Count, items(k + 1), Nothing))
-                    Dim names = NamesOf(g)
-                    If cname Is Nothing Then cname = String.Join("_", names)
-                    res.Statements.Add("CREATE UNIQUE INDEX " & SqlText.QuoteName(IndexName(table, cname)) & " ON " & qt & " (" & JoinNames(names) & ")")
-                    Return
-                End If
-                If cname IsNot Nothing Then Return ' FOREIGN KEY / CHECK: not kept
                 For Each def In SqlText.SplitCommas(items.GetRange(k, items.Count - k))
-                    Dim c = ParseColumn(def)
-                    res.Statements.Add("ALTER TABLE " & qt & " ADD COLUMN " & ColumnSql(c, False, False, True))
-                    If c.Unique OrElse c.ColumnPk Then
-                        res.Statements.Add("CREATE UNIQUE INDEX " & SqlText.QuoteName(IndexName(table, c.Name)) & " ON " & qt & " (" & SqlText.QuoteName(c.Name) & ")")
-                    End If
+                    res.Statements.Add("ALTER TABLE " & qt & " ADD COLUMN " & ColumnSql(ParseColumn(def), False, False, True))
                 Next
             ElseIf action.IsWord("DROP") Then
-                If items(k).IsWord("CONSTRAINT") AndAlso k + 1 < items.Count Then
-                    res.Statements.Add("DROP INDEX IF EXISTS " & SqlText.QuoteName(IndexName(table, items(k + 1).Name)))
-                    Return
-                End If
                 If items(k).IsWord("COLUMN") Then k += 1
                 If k >= items.Count Then Throw JetErrors.Make("Syntax error in ALTER TABLE statement.")
                 For Each part In SqlText.SplitCommas(items.GetRange(k, items.Count - k))

@@ -13,20 +13,12 @@ Namespace System.Data.OleDb
 
     Public NotInheritable Class OleDbCommand
         Inherits DbCommand
-        Implements ICloneable
 
         Private _commandText As String = ""
         Private _connection As OleDbConnection
         Private ReadOnly _parameters As New OleDbParameterCollection()
         Private _timeout As Integer = 30
         Private _commandType As CommandType = CommandType.Text
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(cmdText As String)
-            CommandText = cmdText
-        End Sub
 
         Public Sub New(cmdText As String, connection As OleDbConnection)
             CommandText = cmdText
@@ -110,20 +102,8 @@ Namespace System.Data.OleDb
         Public Overrides Sub Prepare()
         End Sub
 
-        Public Shadows Function CreateParameter() As OleDbParameter
-            Return New OleDbParameter()
-        End Function
-
         Protected Overrides Function CreateDbParameter() As DbParameter
-            Return CreateParameter()
-        End Function
-
-        Public Function Clone() As Object Implements ICloneable.Clone
-            Dim c As New OleDbCommand(_commandText, _connection)
-            For Each p As OleDbParameter In _parameters
-                c.Parameters.Add(New OleDbParameter(p.ParameterName, p.Value))
-            Next
-            Return c
+            Return New OleDbParameter()
         End Function
 
         Public Overrides Function ExecuteNonQuery() As Integer

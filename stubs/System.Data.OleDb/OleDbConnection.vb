@@ -16,7 +16,6 @@ Namespace System.Data.OleDb
 
     Public NotInheritable Class OleDbConnection
         Inherits DbConnection
-        Implements ICloneable
 
         Private _connectionString As String = ""
         Private _inner As SqliteConnection
@@ -52,20 +51,6 @@ Namespace System.Data.OleDb
         Public Overrides ReadOnly Property DataSource As String
             Get
                 Return _dataSource
-            End Get
-        End Property
-
-        Public ReadOnly Property Provider As String
-            Get
-                Dim b As New DbConnectionStringBuilder()
-                Try
-                    b.ConnectionString = _connectionString
-                Catch
-                    Return ""
-                End Try
-                Dim v As Object = Nothing
-                If b.TryGetValue("Provider", v) Then Return Convert.ToString(v, JetValues.Inv)
-                Return ""
             End Get
         End Property
 
@@ -145,16 +130,8 @@ Namespace System.Data.OleDb
             Throw New NotSupportedException("Transactions are not done by this stand-in.")
         End Function
 
-        Public Shadows Function CreateCommand() As OleDbCommand
-            Return New OleDbCommand("", Me)
-        End Function
-
         Protected Overrides Function CreateDbCommand() As DbCommand
-            Return CreateCommand()
-        End Function
-
-        Public Function Clone() As Object Implements ICloneable.Clone
-            Return New OleDbConnection(_connectionString)
+            Return New OleDbCommand("", Me)
         End Function
 
         Protected Overrides Sub Dispose(disposing As Boolean)

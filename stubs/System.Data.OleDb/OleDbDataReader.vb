@@ -347,9 +347,7 @@ Namespace System.Data.OleDb
         End Function
 
         Public Overrides Function GetInt64(ordinal As Integer) As Long
-            Dim v = GetValue(ordinal)
-            If TypeOf v Is Long Then Return DirectCast(v, Long)
-            Throw New InvalidCastException("Specified cast is not valid.")
+            Return Typed(Of Long)(ordinal)
         End Function
 
         Public Overrides Function GetDouble(ordinal As Integer) As Double

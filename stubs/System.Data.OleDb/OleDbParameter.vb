@@ -11,7 +11,6 @@ Namespace System.Data.OleDb
 
     Public NotInheritable Class OleDbParameter
         Inherits DbParameter
-        Implements ICloneable
 
         Private _name As String = ""
         Private _value As Object
@@ -77,10 +76,6 @@ Namespace System.Data.OleDb
                 _value = value
             End Set
         End Property
-
-        Public Function Clone() As Object Implements ICloneable.Clone
-            Return New OleDbParameter(_name, _value)
-        End Function
 
         Public Overrides Function ToString() As String
             Return _name

@@ -5,7 +5,7 @@ Imports System.Windows.Controls
 
 Namespace Microsoft.Windows.Controls
     Public Class BusyIndicator
-        Inherits ContentControl
+        Inherits HostedContentControl
 
         Public Shared ReadOnly IsBusyProperty As DependencyProperty =
             DependencyProperty.Register("IsBusy", GetType(Boolean), GetType(BusyIndicator),
@@ -20,8 +20,7 @@ Namespace Microsoft.Windows.Controls
             myPresenter.SetBinding(ContentPresenter.ContentProperty, New Data.Binding("Content") With {.Source = Me})
             myHost.Children.Add(myPresenter)
             myHost.Children.Add(myBusyNote)
-            Template = New ControlTemplate(GetType(BusyIndicator))
-            AddVisualChild(myHost)
+            SetHost(myHost)
         End Sub
 
         Public Property IsBusy As Boolean
@@ -38,25 +37,5 @@ Namespace Microsoft.Windows.Controls
             busy.myBusyNote.Visibility = If(CBool(e.NewValue), Visibility.Visible, Visibility.Collapsed)
             busy.myPresenter.IsEnabled = Not CBool(e.NewValue)
         End Sub
-
-        Protected Overrides ReadOnly Property VisualChildrenCount As Integer
-            Get
-                Return 1
-            End Get
-        End Property
-
-        Protected Overrides Function GetVisualChild(index As Integer) As Media.Visual
-            Return myHost
-        End Function
-
-        Protected Overrides Function MeasureOverride(constraint As Size) As Size
-            myHost.Measure(constraint)
-            Return myHost.DesiredSize
-        End Function
-
-        Protected Overrides Function ArrangeOverride(arrangeBounds As Size) As Size
-            myHost.Arrange(New Rect(arrangeBounds))
-            Return arrangeBounds
-        End Function
     End Class
 End Namespace

@@ -7,7 +7,7 @@ Imports System.Windows.Media
 
 Namespace Microsoft.Windows.Controls
     Public Class ChildWindow
-        Inherits ContentControl
+        Inherits HostedContentControl
 
         Public Shared ReadOnly CaptionProperty As DependencyProperty =
             DependencyProperty.Register("Caption", GetType(String), GetType(ChildWindow), New PropertyMetadata(""))
@@ -41,8 +41,7 @@ Namespace Microsoft.Windows.Controls
             layout.Children.Add(presenter)
             myHost.Child = layout
 
-            Template = New ControlTemplate(GetType(ChildWindow))
-            AddVisualChild(myHost)
+            SetHost(myHost)
         End Sub
 
         Public Property Caption As String
@@ -84,25 +83,5 @@ Namespace Microsoft.Windows.Controls
             myDisabledSiblings.Clear()
             Visibility = Visibility.Collapsed
         End Sub
-
-        Protected Overrides ReadOnly Property VisualChildrenCount As Integer
-            Get
-                Return 1
-            End Get
-        End Property
-
-        Protected Overrides Function GetVisualChild(index As Integer) As Visual
-            Return myHost
-        End Function
-
-        Protected Overrides Function MeasureOverride(constraint As Size) As Size
-            myHost.Measure(constraint)
-            Return myHost.DesiredSize
-        End Function
-
-        Protected Overrides Function ArrangeOverride(arrangeBounds As Size) As Size
-            myHost.Arrange(New Rect(arrangeBounds))
-            Return arrangeBounds
-        End Function
     End Class
 End Namespace
