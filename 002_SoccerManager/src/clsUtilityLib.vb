@@ -16,13 +16,11 @@ Public Class clsUtilityLib
     End Function
 
     Public Function RdrIntField(ByVal rdr As OleDbDataReader, ByVal sCol As String, Optional ByVal iDefault As Integer = 0) As Integer
-        If IsDBNull(rdr(sCol)) Then Return iDefault
-        Return CInt(rdr(sCol))
+        Return IntValue(rdr(sCol), iDefault)
     End Function
 
     Public Function RdrDtField(ByVal rdr As OleDbDataReader, ByVal sCol As String) As Nullable(Of Date)
-        If IsDBNull(rdr(sCol)) Then Return Nothing
-        Return CDate(rdr(sCol))
+        Return DtValue(rdr(sCol))
     End Function
 
     Public Function DsStrField(ByVal tbl As DataTable, ByVal iRow As Integer, ByVal sCol As String, _
@@ -31,23 +29,30 @@ Public Class clsUtilityLib
     End Function
 
     Public Function DsIntField(ByVal tbl As DataTable, ByVal iRow As Integer, ByVal sCol As String, Optional ByVal iDefault As Integer = 0) As Integer
-        If IsDBNull(tbl.Rows(iRow)(sCol)) Then Return iDefault
-        Return CInt(tbl.Rows(iRow)(sCol))
+        Return IntValue(tbl.Rows(iRow)(sCol), iDefault)
     End Function
 
     Public Function DsLongField(ByVal tbl As DataTable, ByVal lRow As Long, ByVal sCol As String, Optional ByVal lDefault As Long = 0) As Long
-        If IsDBNull(tbl.Rows(CInt(lRow))(sCol)) Then Return lDefault
-        Return CLng(tbl.Rows(CInt(lRow))(sCol))
+        Dim oValue As Object = tbl.Rows(CInt(lRow))(sCol)
+        Return If(IsDBNull(oValue), lDefault, CLng(oValue))
     End Function
 
     Public Function DsDtField(ByVal tbl As DataTable, ByVal iRow As Integer, ByVal sCol As String) As Nullable(Of Date)
-        If IsDBNull(tbl.Rows(iRow)(sCol)) Then Return Nothing
-        Return CDate(tbl.Rows(iRow)(sCol))
+        Return DtValue(tbl.Rows(iRow)(sCol))
     End Function
 
     Private Function StrValue(ByVal oValue As Object, ByVal bTrim As Boolean, ByVal sDefault As String) As String
         If IsDBNull(oValue) Then Return sDefault
         Return If(bTrim, CStr(oValue).Trim, CStr(oValue))
+    End Function
+
+    Private Function IntValue(ByVal oValue As Object, ByVal iDefault As Integer) As Integer
+        Return If(IsDBNull(oValue), iDefault, CInt(oValue))
+    End Function
+
+    Private Function DtValue(ByVal oValue As Object) As Nullable(Of Date)
+        If IsDBNull(oValue) Then Return Nothing
+        Return CDate(oValue)
     End Function
 
     ''' <summary>

@@ -252,6 +252,14 @@ Partial Public Class wndSeasonToFile
     End Function
 
     ''' <summary>
+    ''' The team's colour for its links, red when it has none, as wndCalendar colours them.
+    ''' </summary>
+    Private Function LinkColor(ByVal sTeamColor As String) As Color
+        If sTeamColor <> "" Then Return ColorConverter.ConvertFromString(sTeamColor)
+        Return Color.FromRgb(255, 0, 0)
+    End Function
+
+    ''' <summary>
     ''' The team's games and practices of one month as calendar links, built as wndCalendar does.
     ''' </summary>
     Private Function GetMonthLinks(iMonth As Integer, iYear As Integer) As ArrayList
@@ -268,11 +276,7 @@ Partial Public Class wndSeasonToFile
                 myLink.LinkDate = gameRec.Game_Date
                 myLink.LinkText = gameRec.Played_Against
                 myLink.LinkType = clsMonthLinkData.Link_Type.Game
-                If gameRec.Team_Color <> "" Then
-                    myLink.LinkColor = ColorConverter.ConvertFromString(gameRec.Team_Color)
-                Else
-                    myLink.LinkColor = Color.FromRgb(255, 0, 0)
-                End If
+                myLink.LinkColor = LinkColor(gameRec.Team_Color)
                 myLinks.Add(myLink)
             Next
 
@@ -282,11 +286,7 @@ Partial Public Class wndSeasonToFile
                 myLink.LinkDate = pracRec.Practice_Date
                 myLink.LinkText = pracRec.Short_Description
                 myLink.LinkType = clsMonthLinkData.Link_Type.Practice
-                If pracRec.Team_Color <> "" Then
-                    myLink.LinkColor = ColorConverter.ConvertFromString(pracRec.Team_Color)
-                Else
-                    myLink.LinkColor = Color.FromRgb(255, 0, 0)
-                End If
+                myLink.LinkColor = LinkColor(pracRec.Team_Color)
                 myLinks.Add(myLink)
             Next
 
