@@ -11,10 +11,10 @@ Public Class ExportJobsTests
 
     <Fact>
     Public Sub PlayerStatsXmlHoldsEachPlayersSeasonsWithTheirCounts()
-        Dim iTeamID As Integer = ReportJobsTests.AddTeam("Hawks")
+        Dim iTeamID As Integer = AddTeam("Hawks").Team_ID
         Dim iLeague As Integer = ReportJobsTests.AddSeasonType("League", 1)
-        Dim spring As clsSeasonRec = ReportJobsTests.AddSeason(iTeamID, "Spring", iLeague)
-        Dim fall As clsSeasonRec = ReportJobsTests.AddSeason(iTeamID, "Fall")
+        Dim spring As clsSeasonRec = AddSeason(iTeamID, "Spring", iLeague)
+        Dim fall As clsSeasonRec = AddSeason(iTeamID, "Fall")
         Dim ann As clsPlayerRec = ReportJobsTests.AddPlayer(spring.Season_ID, "Ann")
         ReportJobsTests.AddPlayer(spring.Season_ID, "Bea")
         ReportJobsTests.AddPlayer(fall.Season_ID, "Ann", ann)

@@ -10,15 +10,7 @@ Public Class GameJobsTests
 
     ''' <summary>A team and its season, as wndAddTeam and wndAddSeason make them.</summary>
     Friend Shared Function NewSeason(ByVal sName As String, Optional ByVal iTeamID As Integer = -1) As clsSeasonRec
-        If iTeamID = -1 Then
-            Dim myTeam As New clsTeamRec With {.Team_Name = "Hawks", .Sort_Order = 1}
-            Assert.True(New clsTeams().AddTeam(myTeam, ""))
-            iTeamID = myTeam.Team_ID
-        End If
-        Dim mySeason As New clsSeasonRec With {.Team_ID = iTeamID, .Season_Name = sName, .Max_Players_On_Field = 2,
-            .Number_Of_Breaks = 2, .Break_Time = 25}
-        Assert.True(New clsSeasons().AddSeason(mySeason, ""))
-        Return New clsSeasons().GetSeasonForSeasonID(mySeason.Season_ID)
+        Return AddSeason(If(iTeamID = -1, AddTeam("Hawks").Team_ID, iTeamID), sName)
     End Function
 
     ''' <summary>Players added to the season's roster, as wndPlayers2 adds them.</summary>

@@ -8,21 +8,6 @@ Imports System.Collections.ObjectModel
 Public Class ReportJobsTests
     Inherits DbTest
 
-    ''' <summary>A team as wndAddTeam adds it.</summary>
-    Friend Shared Function AddTeam(ByVal sName As String) As Integer
-        Dim myTeam As New clsTeamRec With {.Team_Name = sName, .Sort_Order = 1}
-        Assert.True(New clsTeams().AddTeam(myTeam, ""))
-        Return myTeam.Team_ID
-    End Function
-
-    ''' <summary>A season as wndAddSeason adds it; 0 is "no season type chosen".</summary>
-    Friend Shared Function AddSeason(ByVal iTeamID As Integer, ByVal sName As String, Optional ByVal iTypeID As Integer = 0) As clsSeasonRec
-        Dim mySeason As New clsSeasonRec With {.Team_ID = iTeamID, .Season_Name = sName, .Max_Players_On_Field = 2,
-            .Number_Of_Breaks = 2, .Break_Time = 25, .Season_Type_ID = iTypeID}
-        Assert.True(New clsSeasons().AddSeason(mySeason, ""))
-        Return New clsSeasons().GetSeasonForSeasonID(mySeason.Season_ID)
-    End Function
-
     ''' <summary>Season types as wndAddSeasonType adds them (Sort_Order given: see the report).</summary>
     Friend Shared Function AddSeasonType(ByVal sName As String, ByVal iSort As Integer) As Integer
         Dim myType As New clsSeasonTypeRec With {.Season_Type = sName, .Sort_Order = iSort}
@@ -72,8 +57,8 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub CalendarShowsAMonthsGamesAndPracticesForOneTeamOrAll()
-        Dim hawks As clsSeasonRec = AddSeason(AddTeam("Hawks"), "Spring")
-        Dim owls As clsSeasonRec = AddSeason(AddTeam("Owls"), "Spring")
+        Dim hawks As clsSeasonRec = AddSeason(AddTeam("Hawks").Team_ID, "Spring")
+        Dim owls As clsSeasonRec = AddSeason(AddTeam("Owls").Team_ID, "Spring")
         Dim ann As clsPlayerRec = AddPlayer(hawks.Season_ID, "Ann")
         AddGame(hawks.Season_ID, "Rovers", New Date(2026, 4, 4), 1, ann, ann)
         AddGame(hawks.Season_ID, "United", New Date(2026, 5, 2), 0)
@@ -97,7 +82,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub StandingsAreKeptInPointsOrderAsTeamsAreAddedUpdatedAndRemoved()
-        Dim mySeason As clsSeasonRec = AddSeason(AddTeam("Hawks"), "Spring")
+        Dim mySeason As clsSeasonRec = AddSeason(AddTeam("Hawks").Team_ID, "Spring")
         Dim standings As New clsSeasonStandings
         ' Add Team: FillTeamStandingsClass stores -1 for a count left empty.
         standings.AddTeam(New clsSeasonStandingsRec With {.Season_ID = mySeason.Season_ID, .Team_Standings_ID = -1, .Team_Name = "Rovers",
@@ -124,7 +109,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub SeasonEvaluationIsSavedAndTheReportListsEverySeasonsEvaluation()
-        Dim iTeamID As Integer = AddTeam("Hawks")
+        Dim iTeamID As Integer = AddTeam("Hawks").Team_ID
         Dim spring As clsSeasonRec = AddSeason(iTeamID, "Spring")
         AddSeason(iTeamID, "Fall")
         ' wndSeasonEval: typing marks the season modified; Save writes it.
@@ -141,7 +126,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub PlayerEvaluationsAreSavedPerSeasonAndReportedPerPlayer()
-        Dim iTeamID As Integer = AddTeam("Hawks")
+        Dim iTeamID As Integer = AddTeam("Hawks").Team_ID
         Dim spring As clsSeasonRec = AddSeason(iTeamID, "Spring")
         Dim fall As clsSeasonRec = AddSeason(iTeamID, "Fall")
         Dim ann As clsPlayerRec = AddPlayer(spring.Season_ID, "Ann")
@@ -167,7 +152,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub PositionCountsListEachPlayersPositionGroupPerBreakPlayed()
-        Dim mySeason As clsSeasonRec = AddSeason(AddTeam("Hawks"), "Spring")
+        Dim mySeason As clsSeasonRec = AddSeason(AddTeam("Hawks").Team_ID, "Spring")
         Dim ann As clsPlayerRec = AddPlayer(mySeason.Season_ID, "Ann")
         Dim bea As clsPlayerRec = AddPlayer(mySeason.Season_ID, "Bea")
         Dim groups As New clsGroups
@@ -200,7 +185,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub BirthdaysListPlayersWithADateApartFromThoseWithout()
-        Dim iTeamID As Integer = AddTeam("Hawks")
+        Dim iTeamID As Integer = AddTeam("Hawks").Team_ID
         Dim mySeason As clsSeasonRec = AddSeason(iTeamID, "Spring")
         Dim players As New clsPlayers
         For Each p As clsPlayerRec In {New clsPlayerRec With {.Player_Name = "Ann", .Birthdate = New Date(2015, 3, 2), .Is_Active = True},
@@ -224,7 +209,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub PlayerResultsAndPlayerStatsCountEachPlayersGoalsAssistsAndStats()
-        Dim iTeamID As Integer = AddTeam("Hawks")
+        Dim iTeamID As Integer = AddTeam("Hawks").Team_ID
         Dim spring As clsSeasonRec = AddSeason(iTeamID, "Spring")
         Dim fall As clsSeasonRec = AddSeason(iTeamID, "Fall")
         Dim ann As clsPlayerRec = AddPlayer(spring.Season_ID, "Ann")
@@ -252,7 +237,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub WonLostAllGamesAndScoreAnalysisCountTheTeamsResults()
-        Dim iTeamID As Integer = AddTeam("Hawks")
+        Dim iTeamID As Integer = AddTeam("Hawks").Team_ID
         Dim iLeague As Integer = AddSeasonType("League", 1)
         Dim iCup As Integer = AddSeasonType("Cup", 2)
         Dim spring As clsSeasonRec = AddSeason(iTeamID, "Spring", iLeague)
@@ -287,7 +272,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub PracticeReportsCountEachPlayersHeldAndMissedPractices()
-        Dim iTeamID As Integer = AddTeam("Hawks")
+        Dim iTeamID As Integer = AddTeam("Hawks").Team_ID
         Dim spring As clsSeasonRec = AddSeason(iTeamID, "Spring")
         Dim fall As clsSeasonRec = AddSeason(iTeamID, "Fall")
         Dim ann As clsPlayerRec = AddPlayer(spring.Season_ID, "Ann")
@@ -325,7 +310,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub CalendarQueriesMatchTheMonthAndTheYearExactly()
-        Dim mySeason As clsSeasonRec = AddSeason(AddTeam("Hawks"), "All year")
+        Dim mySeason As clsSeasonRec = AddSeason(AddTeam("Hawks").Team_ID, "All year")
         AddGame(mySeason.Season_ID, "January", New Date(2026, 1, 10), 0)
         AddGame(mySeason.Season_ID, "November", New Date(2026, 11, 10), 0)
         AddGame(mySeason.Season_ID, "Last January", New Date(2025, 1, 31), 0)
@@ -344,14 +329,14 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub SeasonTypeFiltersKeepOnlySeasonsOfTheTypesListed()
-        Dim iTeamID As Integer = AddTeam("Hawks")
+        Dim iTeamID As Integer = AddTeam("Hawks").Team_ID
         Dim iLeague As Integer = AddSeasonType("League", 2)
         Dim iCup As Integer = AddSeasonType("Cup", 1)
         AddSeasonType("Indoor", 3)
         Dim league As clsSeasonRec = AddSeason(iTeamID, "League 2026", iLeague)
         AddSeason(iTeamID, "Cup 2026", iCup)
         AddSeason(iTeamID, "Friendlies")
-        AddSeason(AddTeam("Owls"), "Owls League", iLeague)
+        AddSeason(AddTeam("Owls").Team_ID, "Owls League", iLeague)
         Dim ann As clsPlayerRec = AddPlayer(league.Season_ID, "Ann")
         Dim seasons As New clsSeasons
 
@@ -366,7 +351,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub TotalsRowsAddUpEachBreakAndStatCountsStayInTheirSeason()
-        Dim iTeamID As Integer = AddTeam("Hawks")
+        Dim iTeamID As Integer = AddTeam("Hawks").Team_ID
         Dim spring As clsSeasonRec = AddSeason(iTeamID, "Spring")
         Dim fall As clsSeasonRec = AddSeason(iTeamID, "Fall")
         Dim ann As clsPlayerRec = AddPlayer(spring.Season_ID, "Ann")
@@ -388,7 +373,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub AttendanceCountsOnlyPracticesAlreadyHeld()
-        Dim mySeason As clsSeasonRec = AddSeason(AddTeam("Hawks"), "Spring")
+        Dim mySeason As clsSeasonRec = AddSeason(AddTeam("Hawks").Team_ID, "Spring")
         Dim ann As clsPlayerRec = AddPlayer(mySeason.Season_ID, "Ann")
         AddPractice(mySeason.Season_ID, "Held", New Date(2025, 4, 2), ann)
         AddPractice(mySeason.Season_ID, "Held too", New Date(2025, 4, 9))
@@ -403,7 +388,7 @@ Public Class ReportJobsTests
 
     <Fact>
     Public Sub EvaluationOfAPlayerNotOnTheSeasonIsNotSaved()
-        Dim iTeamID As Integer = AddTeam("Hawks")
+        Dim iTeamID As Integer = AddTeam("Hawks").Team_ID
         Dim spring As clsSeasonRec = AddSeason(iTeamID, "Spring")
         Dim fall As clsSeasonRec = AddSeason(iTeamID, "Fall")
         Dim ann As clsPlayerRec = AddPlayer(spring.Season_ID, "Ann")

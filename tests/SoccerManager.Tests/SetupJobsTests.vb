@@ -65,12 +65,6 @@ Public Class SetupJobsTests
         Return mySeason
     End Function
 
-    Private Shared Function NewTeam(ByVal sName As String) As clsTeamRec
-        Dim myTeam As New clsTeamRec With {.Team_Name = sName, .Sort_Order = 1}
-        Assert.True(New clsTeams().AddTeam(myTeam, ""))
-        Return myTeam
-    End Function
-
     ''' <summary>wndPlayers2's Add New Player: FillPlayerClass, AddPlayer, AddPlayerToSeason.</summary>
     Private Shared Function AddNewPlayer(ByVal iSeasonID As Integer, ByVal sName As String, ByVal sUniform As String) As clsPlayerRec
         Dim players As New clsPlayers
@@ -219,7 +213,7 @@ Public Class SetupJobsTests
 
     <Fact>
     Public Sub SeasonsAreAddedEditedAndDeletedAndTheMenuFollows()
-        Dim myTeam As clsTeamRec = NewTeam("Hawks")
+        Dim myTeam As clsTeamRec = AddTeam("Hawks")
         Dim types As New clsSeasonType
         Dim cup As New clsSeasonTypeRec With {.Season_Type = "Cup", .Sort_Order = 1}
         types.AddSeasonType(cup)
@@ -251,7 +245,7 @@ Public Class SetupJobsTests
 
     <Fact>
     Public Sub RosterTakesNewAndExistingPlayersEditsThemAndRemovesOne()
-        Dim myTeam As clsTeamRec = NewTeam("Hawks")
+        Dim myTeam As clsTeamRec = AddTeam("Hawks")
         Dim spring As clsSeasonRec = AddSeasonAsWindow(myTeam, "Spring")
         Dim fall As clsSeasonRec = AddSeasonAsWindow(myTeam, "Fall")
         Dim players As New clsPlayers
@@ -277,7 +271,7 @@ Public Class SetupJobsTests
 
     <Fact>
     Public Sub FormationIsSavedWithItsPositionsAndEditedWhileUnused()
-        Dim mySeason As clsSeasonRec = AddSeasonAsWindow(NewTeam("Hawks"), "Spring", 3)
+        Dim mySeason As clsSeasonRec = AddSeasonAsWindow(AddTeam("Hawks"), "Spring", 3)
         Dim groups As New clsGroups
         groups.AddGroup(New clsGroupRec With {.Group_Name = "Forward"})
         groups.AddGroup(New clsGroupRec With {.Group_Name = "Goalie"})
@@ -304,7 +298,7 @@ Public Class SetupJobsTests
 
     <Fact>
     Public Sub EditAllPlayersSavesTheModifiedRowsIncludingInactivePlayers()
-        Dim mySeason As clsSeasonRec = AddSeasonAsWindow(NewTeam("Hawks"), "Spring")
+        Dim mySeason As clsSeasonRec = AddSeasonAsWindow(AddTeam("Hawks"), "Spring")
         AddNewPlayer(mySeason.Season_ID, "Ann", "7")
         AddNewPlayer(mySeason.Season_ID, "Bea", "8")
         Dim players As New clsPlayers
@@ -325,7 +319,7 @@ Public Class SetupJobsTests
 
     <Fact>
     Public Sub CopySeasonCopiesItsSettingsPlayersAndFormations()
-        Dim myTeam As clsTeamRec = NewTeam("Hawks")
+        Dim myTeam As clsTeamRec = AddTeam("Hawks")
         Dim types As New clsSeasonType
         Dim cup As New clsSeasonTypeRec With {.Season_Type = "Cup", .Sort_Order = 1}
         types.AddSeasonType(cup)
@@ -352,7 +346,7 @@ Public Class SetupJobsTests
     <Fact>
     Public Sub TeamAndSeasonDeletesAreRefusedWhileInUse()
         Dim teams As New clsTeams
-        Dim myTeam As clsTeamRec = NewTeam("Hawks")
+        Dim myTeam As clsTeamRec = AddTeam("Hawks")
         Dim spring As clsSeasonRec = AddSeasonAsWindow(myTeam, "Spring")
         Dim fall As clsSeasonRec = AddSeasonAsWindow(myTeam, "Fall")
         AddGame(spring.Season_ID)
@@ -370,7 +364,7 @@ Public Class SetupJobsTests
 
     <Fact>
     Public Sub RemoveFromTeamIsBlockedByGoalsOrStatValuesInTheSeason()
-        Dim mySeason As clsSeasonRec = AddSeasonAsWindow(NewTeam("Hawks"), "Spring")
+        Dim mySeason As clsSeasonRec = AddSeasonAsWindow(AddTeam("Hawks"), "Spring")
         Dim ann As clsPlayerRec = AddNewPlayer(mySeason.Season_ID, "Ann", "7")
         Dim bea As clsPlayerRec = AddNewPlayer(mySeason.Season_ID, "Bea", "8")
         Dim cy As clsPlayerRec = AddNewPlayer(mySeason.Season_ID, "Cy", "9")
@@ -390,7 +384,7 @@ Public Class SetupJobsTests
 
     <Fact>
     Public Sub FormationEditIsRefusedOnceLineupsUseItAndANameIsUsedOncePerSeason()
-        Dim mySeason As clsSeasonRec = AddSeasonAsWindow(NewTeam("Hawks"), "Spring", 1)
+        Dim mySeason As clsSeasonRec = AddSeasonAsWindow(AddTeam("Hawks"), "Spring", 1)
         Dim rec As clsSchemeRec = AddFormation(mySeason.Season_ID, "Solo", Tuple.Create(21, "Keeper", 0))
         Dim ann As clsPlayerRec = AddNewPlayer(mySeason.Season_ID, "Ann", "1")
         Dim schemes As New clsSchemes
@@ -401,12 +395,12 @@ Public Class SetupJobsTests
 
         Assert.True(schemes.ArePlayersPositionedInScheme(rec.Scheme_ID))
         Assert.True(schemes.SchemeNameExistsForSeason(mySeason.Season_ID, "Solo"))
-        Assert.False(schemes.SchemeNameExistsForSeason(AddSeasonAsWindow(NewTeam("Owls"), "Spring", 1).Season_ID, "Solo"))
+        Assert.False(schemes.SchemeNameExistsForSeason(AddSeasonAsWindow(AddTeam("Owls"), "Spring", 1).Season_ID, "Solo"))
     End Sub
 
     <Fact>
     Public Sub AddExistingPlayerFindsAPlayerAlreadyOnTheRoster()
-        Dim mySeason As clsSeasonRec = AddSeasonAsWindow(NewTeam("Hawks"), "Spring")
+        Dim mySeason As clsSeasonRec = AddSeasonAsWindow(AddTeam("Hawks"), "Spring")
         Dim ann As clsPlayerRec = AddNewPlayer(mySeason.Season_ID, "Ann", "7")
         Dim players As New clsPlayers
 

@@ -22,6 +22,21 @@ Public MustInherit Class DbTest
         Return New clsUtilityLib().ImageStore() & "SoccerLineups.mdb"
     End Function
 
+    ''' <summary>A team as wndAddTeam adds it.</summary>
+    Protected Shared Function AddTeam(ByVal sName As String) As clsTeamRec
+        Dim myTeam As New clsTeamRec With {.Team_Name = sName, .Sort_Order = 1}
+        Assert.True(New clsTeams().AddTeam(myTeam, ""))
+        Return myTeam
+    End Function
+
+    ''' <summary>A season as wndAddSeason adds it, read back; 0 is "no season type chosen".</summary>
+    Protected Shared Function AddSeason(ByVal iTeamID As Integer, ByVal sName As String, Optional ByVal iTypeID As Integer = 0) As clsSeasonRec
+        Dim mySeason As New clsSeasonRec With {.Team_ID = iTeamID, .Season_Name = sName, .Max_Players_On_Field = 2,
+            .Number_Of_Breaks = 2, .Break_Time = 25, .Season_Type_ID = iTypeID}
+        Assert.True(New clsSeasons().AddSeason(mySeason, ""))
+        Return New clsSeasons().GetSeasonForSeasonID(mySeason.Season_ID)
+    End Function
+
     ''' <summary>
     ''' One value read straight from the database, as text.
     ''' </summary>
