@@ -42,7 +42,20 @@ Implements INotifyPropertyChanged.PropertyChanged
 #End Region
 
 #Region "Properties"
+    Private myEntityState As EntityStateEnum
+
+    ''' <summary>
+    ''' Every change announces IsDirty, so a control bound to IsDirty follows the state.
+    ''' </summary>
     Public Property EntityState As EntityStateEnum
+        Get
+            Return myEntityState
+        End Get
+        Set(ByVal value As EntityStateEnum)
+            myEntityState = value
+            RaisePropertyChangedEvent("IsDirty")
+        End Set
+    End Property
 
     Public Property IsDirty As Boolean
         Get

@@ -55,7 +55,7 @@ Public Class CalendarControl
     Public Event YearChanged(ByVal sMonthName As String, ByVal iMonthNumber As Integer, ByVal iYear As Integer)
     Public Event MonthChanged(ByVal sMonthName As String, ByVal iMonthNumber As Integer, ByVal iYear As Integer)
     Public Event DateSelected(ByVal dtSelected As Date)
-    Public Event LinkSelected(ByVal iLinkID As Integer)
+    Public Event LinkSelected(ByVal iLinkID As Integer, ByVal linkType As clsMonthLinkData.Link_Type)
 
     Private Sub ctrlCalendar_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
     End Sub
@@ -316,6 +316,8 @@ Public Class CalendarControl
                         ' The text after the prefix is read back as the ID in both mouse handlers,
                         ' so LinkID must stay a plain integer for the round trip.
                         myLink.Name = sControlName & myLinks.LinkID
+                        ' The type tells a game from a practice with the same ID.
+                        myLink.Tag = myLinks.LinkType
                         myLink.Text = myLinks.LinkText
                         myLink.FontFamily = fntLinkFontFam
                         myLink.Foreground = New SolidColorBrush(myLinks.LinkColor)
@@ -363,7 +365,7 @@ Public Class CalendarControl
             myLink = sender
 
             'Raise The Link Selected Event
-            RaiseEvent LinkSelected(Mid(myLink.Name, sControlName.Length + 1))
+            RaiseEvent LinkSelected(Mid(myLink.Name, sControlName.Length + 1), myLink.Tag)
 
         Catch
             Exit Sub
@@ -382,7 +384,7 @@ Public Class CalendarControl
             Dim iLinkID As Integer = Mid(myLink.Name, sControlName.Length + 1)
 
             'Add the link information at the selected date to the calendar
-            Dim query = From links As clsMonthLinkData In arrCurrMonthLinks Where links.LinkID = iLinkID
+            Dim query = From links As clsMonthLinkData In arrCurrMonthLinks Where links.LinkID = iLinkID AndAlso links.LinkType = myLink.Tag
             For Each lnk As clsMonthLinkData In query
 
                 '****Add Details - They May Be Text Or Easy To Reach Links

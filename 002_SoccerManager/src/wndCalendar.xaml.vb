@@ -68,14 +68,16 @@ Public Class wndCalendar
     Private Sub myCal_DateSelected(dtSelected As Date) Handles myCal.DateSelected
     End Sub
 
-    Private Sub myCal_LinkSelected(iLinkID As Integer) Handles myCal.LinkSelected
-        ' Games are searched first, so if a game and a practice share an ID, the game's popup
-        ' opens. Only entries loaded for the month on screen can be found.
-        Dim lstTempGames = From g In lstGames Let theGame = g Where theGame.Game_ID = iLinkID Select theGame
+    Private Sub myCal_LinkSelected(iLinkID As Integer, linkType As clsMonthLinkData.Link_Type) Handles myCal.LinkSelected
+        ' The link's type picks the list, as a game and a practice may share an ID. Only entries
+        ' loaded for the month on screen can be found.
+        If linkType = clsMonthLinkData.Link_Type.Game Then
+            Dim lstTempGames = From g In lstGames Let theGame = g Where theGame.Game_ID = iLinkID Select theGame
 
-        If lstTempGames.Count > 0 Then
-            myGameDetail.GameRec = lstTempGames(0)
-            myGameDetail.OpenPopup()
+            If lstTempGames.Count > 0 Then
+                myGameDetail.GameRec = lstTempGames(0)
+                myGameDetail.OpenPopup()
+            End If
         Else
             Dim lstTempPracs = From p In lstPractices Let thePrac = p Where thePrac.Practice_Plan_ID = iLinkID Select thePrac
 

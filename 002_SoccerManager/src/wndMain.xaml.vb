@@ -60,7 +60,7 @@ Public Class wndMain
     Private myTimeStart As DateTime
     Private myTimeSpan As TimeSpan
     Private fields As clsResultFields
-    Private results As New clsFieldResults()
+    Private results As clsFieldResults
     Private lstOurResultFields As New ObjectModel.ObservableCollection(Of clsResultFieldsRec)
     Private lstTheirResultFields As New ObjectModel.ObservableCollection(Of clsResultFieldsRec)
     ''' <summary>
@@ -155,6 +155,8 @@ Public Class wndMain
                 If lstTeams(0).Seasons.Count > 0 Then
                     mySeason = lstTeams(0).Seasons(0)
                     NewSeasonSelected()
+                Else
+                    CheckForWhatsMissing()
                 End If
             End If
         Catch ex As Exception
@@ -231,10 +233,12 @@ Public Class wndMain
                 txtAddTeam.Visibility = Visibility.Visible
                 bMsgs = True
             Else
-                'We have a team
-                If mySeason Is Nothing Then
+                'We have a team; a season with ID 0 is no season
+                If mySeason.Season_ID = 0 Then
                     'There should be at least one season
                     txtAddSeason.Visibility = Visibility.Visible
+                    txtAddScheme.Visibility = Visibility.Collapsed
+                    txtAddPlayers.Visibility = Visibility.Collapsed
                     bMsgs = True
                 Else
                     'We have a season

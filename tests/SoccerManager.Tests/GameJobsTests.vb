@@ -155,6 +155,31 @@ Public Class GameJobsTests
         Assert.Equal(New Date(2026, 4, 5), lstGames.Single().Game_Date)
     End Sub
 
+    ''' <summary>
+    ''' wndAddGame's and wndSeasonEval's Save buttons bind IsDirty: the record must announce it when
+    ''' an edit marks it, or Save stays disabled.
+    ''' </summary>
+    <Fact>
+    Public Sub EditedGameAndSeasonEvaluationAnnounceIsDirty()
+        Dim lstAnnounced As New List(Of String)
+        ' wndAddGame.BindGameToControls, then typing in txtOpponent.
+        Dim myGame As New clsGameRec
+        myGame.EntityState = clsDirtyDog.EntityStateEnum.Unchanged
+        AddHandler myGame.PropertyChanged, Sub(s, e) lstAnnounced.Add("game " & e.PropertyName)
+        myGame.Played_Against = "Rovers"
+        ' wndSeasonEval.TextBox_KeyDown on the main window's season.
+        NewSeason("Spring")
+        Dim mySeason As clsSeasonRec = New clsTeams().GetTeams().Single().Seasons.Single()
+        AddHandler mySeason.PropertyChanged, Sub(s, e) lstAnnounced.Add("season " & e.PropertyName)
+        Assert.False(mySeason.IsDirty)
+        mySeason.EntityState = clsDirtyDog.EntityStateEnum.Modified
+        mySeason.RowHeaderPropChange()
+
+        Assert.True(myGame.IsDirty And mySeason.IsDirty)
+        Assert.Contains("game IsDirty", lstAnnounced)
+        Assert.Contains("season IsDirty", lstAnnounced)
+    End Sub
+
     <Fact>
     Public Sub AvailabilitySavedForAGameReplacesItsList()
         Dim mySeason As clsSeasonRec = NewSeason("Spring")
