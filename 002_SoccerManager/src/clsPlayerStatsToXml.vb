@@ -152,9 +152,9 @@ Public Class clsPlayerStatsToXml
                         seasonNode.Add(New System.Xml.Linq.XElement("Goals", iResultCnt))
                     Else
                         iResultCnt = oResult.GetResultCountForSeasonPlayerAndFieldID(myPlayer.Player_ID, season.Season_ID, field.Field_ID)
-                        ' Field_Name becomes the element name, so a name that is not a valid XML
-                        ' name, such as one with a space, makes XElement throw.
-                        seasonNode.Add(New System.Xml.Linq.XElement(field.Field_Name, iResultCnt))
+                        ' Field_Name becomes the element name, encoded so that any name, such as
+                        ' one with a space, is a valid XML name ("Shots_x0020_On_x0020_Goal").
+                        seasonNode.Add(New System.Xml.Linq.XElement(System.Xml.XmlConvert.EncodeName(field.Field_Name), iResultCnt))
                     End If
 
                 Next

@@ -212,6 +212,9 @@ Public Class wndBackup
                     DisplayMsg("Backing Up...", True)
                 Else
                     DisplayMsg("Restoring...", True)
+                    ' The open database file cannot be replaced; the next data call opens the
+                    ' restored one.
+                    Call New clsDataAccess().CloseConnection()
                 End If
 
                 'kick off processing

@@ -69,11 +69,10 @@ Public Class wndPracticeDocs2
 
                 ' Populate comboBox.
                 cbAgeGroup.SelectedValuePath = "Age_Group_ID"
-                ' An empty Binding binds to the DataContext itself, so ItemsSource becomes
-                ' lstAgeGroupRecs.
+                ' The combos get their lists as ItemsSource, as their DataContext is the shown
+                ' document, whose tag their SelectedValue binds.
                 cbAgeGroup.DisplayMemberPath = "Age_Group"
-                cbAgeGroup.DataContext = lstAgeGroupRecs
-                cbAgeGroup.SetBinding(ComboBox.ItemsSourceProperty, bindEmpty)
+                cbAgeGroup.ItemsSource = lstAgeGroupRecs
                 ' Leaves nothing selected unless a record has ID -1.
                 cbAgeGroup.SelectedValue = -1
 
@@ -94,8 +93,7 @@ Public Class wndPracticeDocs2
                 ' Populate comboBox.
                 cbDrillType.SelectedValuePath = "Drill_Type_ID"
                 cbDrillType.DisplayMemberPath = "Drill_Type"
-                cbDrillType.DataContext = lstDrillTypeRecs
-                cbDrillType.SetBinding(ComboBox.ItemsSourceProperty, bindEmpty)
+                cbDrillType.ItemsSource = lstDrillTypeRecs
                 cbDrillType.SelectedValue = -1
 
                 ' Populate List Box.

@@ -31,6 +31,7 @@ Partial Public Class wndRptPlayerPractices
 
             lblTeam.Content = myTeam.Team_Name
             SetupWindow()
+            SetupDataGrid()
             LoadSeasonTypes()
             ' Selecting the types builds the report; a team whose seasons have no type selects none.
             If lstSeasonTypes.SelectedItems.Count = 0 AndAlso myPlayer IsNot Nothing Then CreateRpt()
