@@ -371,11 +371,12 @@ namespace SoccerManagerBackup
                         {
                             ProjectData.SetProjectError(exception1);
                             ProjectData.ClearProjectError();
+                            throw;
                         }
                     }
                 }
-                // This flag is only set after the loop finishes, even if every single entry failed
-                // to extract.
+                // This flag is only set after the loop finishes, and only if no entry failed to
+                // extract.
                 this.bFilesRestored = true;
             }
             catch (Exception exception3)
