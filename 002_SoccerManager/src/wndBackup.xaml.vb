@@ -325,9 +325,8 @@ Public Class wndBackup
             Using zip1 As ZipFile = ZipFile.Read(sBackupFile)
                 Dim e As ZipEntry
                 For Each e In zip1
-                    ' Each entry has its own Try so that one unreadable or locked file does not
-                    ' stop the rest; skipped entries are not reported, and the flag below is still
-                    ' set.
+                    ' An entry that cannot be extracted stops the restore and is reported, and the
+                    ' flag below is then not set.
                     Try
                         'unzip out a directory, only for entries that land inside the image store
                         If IsInsideFolder(util.ImageStore, e.FileName) Then
@@ -336,8 +335,7 @@ Public Class wndBackup
                             e.Extract(util.ImageStore, ExtractExistingFileAction.OverwriteSilently)
                         End If
                     Catch exFile As Exception
-                        'do nothing, just continue on with the process
-                        exFile = Nothing
+                        Throw
                     End Try
                 Next
             End Using
