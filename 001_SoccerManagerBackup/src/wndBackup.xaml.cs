@@ -44,20 +44,20 @@ namespace SoccerManagerBackup
             [MethodImpl(MethodImplOptions.Synchronized)]
             set
             {
-                DoWorkEventHandler handler = new DoWorkEventHandler(this.bckgrndExecute_DoWork);
-                RunWorkerCompletedEventHandler handler2 = new RunWorkerCompletedEventHandler(this.bckgrndExecute_RunWorkerCompleted);
+                DoWorkEventHandler doWorkHandler = new DoWorkEventHandler(this.bckgrndExecute_DoWork);
+                RunWorkerCompletedEventHandler completedHandler = new RunWorkerCompletedEventHandler(this.bckgrndExecute_RunWorkerCompleted);
                 BackgroundWorker worker = this._bckgrndExecute;
                 if (worker != null)
                 {
-                    worker.DoWork -= handler;
-                    worker.RunWorkerCompleted -= handler2;
+                    worker.DoWork -= doWorkHandler;
+                    worker.RunWorkerCompleted -= completedHandler;
                 }
                 this._bckgrndExecute = value;
                 worker = this._bckgrndExecute;
                 if (worker != null)
                 {
-                    worker.DoWork += handler;
-                    worker.RunWorkerCompleted += handler2;
+                    worker.DoWork += doWorkHandler;
+                    worker.RunWorkerCompleted += completedHandler;
                 }
             }
         }
@@ -143,8 +143,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                Interaction.MsgBox("Problem with backup/restore process -> " + exception2.Message, MsgBoxStyle.OkOnly, null);
+                Interaction.MsgBox("Problem with backup/restore process -> " + exception.Message, MsgBoxStyle.OkOnly, null);
                 ProjectData.ClearProjectError();
             }
         }
@@ -168,8 +167,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                throw new Exception(exception2.Message);
+                throw new Exception(exception.Message);
             }
         }
 
@@ -184,8 +182,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                throw new Exception(exception2.Message);
+                throw new Exception(exception.Message);
             }
         }
 
@@ -205,8 +202,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                Interaction.MsgBox("Could not select file -> " + exception2.Message, MsgBoxStyle.OkOnly, null);
+                Interaction.MsgBox("Could not select file -> " + exception.Message, MsgBoxStyle.OkOnly, null);
                 ProjectData.ClearProjectError();
             }
         }
@@ -248,8 +244,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                Interaction.MsgBox("Could not complete operation -> " + exception2.Message, MsgBoxStyle.OkOnly, null);
+                Interaction.MsgBox("Could not complete operation -> " + exception.Message, MsgBoxStyle.OkOnly, null);
                 ProjectData.ClearProjectError();
             }
         }
@@ -263,8 +258,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                throw new Exception(exception2.Message);
+                throw new Exception(exception.Message);
             }
         }
 
@@ -281,8 +275,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                throw new Exception(exception2.Message);
+                throw new Exception(exception.Message);
             }
         }
 
@@ -304,8 +297,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                throw new Exception(exception2.Message);
+                throw new Exception(exception.Message);
             }
         }
 
@@ -327,8 +319,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                throw new Exception(exception2.Message);
+                throw new Exception(exception.Message);
             }
         }
 
@@ -367,9 +358,9 @@ namespace SoccerManagerBackup
                                 current.Extract(store, ExtractExistingFileAction.OverwriteSilently);
                             }
                         }
-                        catch (Exception exception1)
+                        catch (Exception exception)
                         {
-                            ProjectData.SetProjectError(exception1);
+                            ProjectData.SetProjectError(exception);
                             ProjectData.ClearProjectError();
                             throw;
                         }
@@ -379,11 +370,10 @@ namespace SoccerManagerBackup
                 // extract.
                 this.bFilesRestored = true;
             }
-            catch (Exception exception3)
+            catch (Exception exception)
             {
-                ProjectData.SetProjectError(exception3);
-                Exception exception2 = exception3;
-                throw new Exception(exception2.Message);
+                ProjectData.SetProjectError(exception);
+                throw new Exception(exception.Message);
             }
         }
 
@@ -411,8 +401,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                Interaction.MsgBox("Could not change text -> " + exception2.Message, MsgBoxStyle.OkOnly, null);
+                Interaction.MsgBox("Could not change text -> " + exception.Message, MsgBoxStyle.OkOnly, null);
                 ProjectData.ClearProjectError();
             }
         }
@@ -426,8 +415,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                Interaction.MsgBox("Could not change text -> " + exception2.Message, MsgBoxStyle.OkOnly, null);
+                Interaction.MsgBox("Could not change text -> " + exception.Message, MsgBoxStyle.OkOnly, null);
                 ProjectData.ClearProjectError();
             }
         }
@@ -456,8 +444,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                throw new Exception(exception2.Message);
+                throw new Exception(exception.Message);
             }
         }
 
@@ -471,8 +458,7 @@ namespace SoccerManagerBackup
             catch (Exception exception)
             {
                 ProjectData.SetProjectError(exception);
-                Exception exception2 = exception;
-                Interaction.MsgBox("Could not load window -> " + exception2.Message, MsgBoxStyle.OkOnly, null);
+                Interaction.MsgBox("Could not load window -> " + exception.Message, MsgBoxStyle.OkOnly, null);
                 ProjectData.ClearProjectError();
             }
         }
