@@ -8,7 +8,6 @@ namespace SoccerManagerBackup
     using Microsoft.Win32;
     using SoccerManagerBackup.My;
     using System;
-    using System.Collections.Generic;
     using System.ComponentModel;
     using System.IO;
     using System.Runtime.CompilerServices;
@@ -190,7 +189,7 @@ namespace SoccerManagerBackup
         {
             try
             {
-                if (Convert.ToBoolean(this.rdoBackup.IsChecked))
+                if (this.rdoBackup.IsChecked == true)
                 {
                     this.GetFileLocForBackup();
                 }
@@ -213,7 +212,7 @@ namespace SoccerManagerBackup
             {
                 // An empty path shows a message and starts nothing. Any other text is passed on
                 // as-is, and a bad path only surfaces as an error once the worker runs.
-                if (Operators.CompareString(this.txtFolderName.Text, "", false) != 0)
+                if (this.txtFolderName.Text != "")
                 {
                     this.myBusyIndicator.IsBusy = true;
                     // Disabling the controls, including the execute button, prevents a second
@@ -289,7 +288,7 @@ namespace SoccerManagerBackup
                     FileName = "SoccerManagerBackup.zip",
                     Title = "Select File For Backup"
                 };
-                if (Convert.ToBoolean(dialog.ShowDialog()))
+                if (dialog.ShowDialog() == true)
                 {
                     this.txtFolderName.Text = dialog.FileName;
                 }
@@ -311,7 +310,7 @@ namespace SoccerManagerBackup
                     FileName = "SoccerManagerBackup.zip",
                     Title = "Select File For Restore"
                 };
-                if (Convert.ToBoolean(dialog.ShowDialog()))
+                if (dialog.ShowDialog() == true)
                 {
                     this.txtFolderName.Text = dialog.FileName;
                 }
@@ -342,11 +341,9 @@ namespace SoccerManagerBackup
             try
             {
                 using (ZipFile zip = ZipFile.Read(this.sBackupFile))
-                using (IEnumerator<ZipEntry> enumerator = zip.GetEnumerator())
                 {
-                    while (enumerator.MoveNext())
+                    foreach (ZipEntry current in zip)
                     {
-                        ZipEntry current = enumerator.Current;
                         try
                         {
                             string store = this.ImageStore();
@@ -429,7 +426,7 @@ namespace SoccerManagerBackup
                 // skips that early call.
                 if (this.bWindowLoaded)
                 {
-                    if (Convert.ToBoolean(this.rdoBackup.IsChecked))
+                    if (this.rdoBackup.IsChecked == true)
                     {
                         this.lblFolderName.Content = "Backup To Folder:";
                         this.cmdExecute.Content = "Backup";
