@@ -5,7 +5,7 @@ Class RoundingConverter
     Implements IValueConverter
 
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
-        If (value <> Nothing) Then
+        If (value IsNot Nothing) Then
             Dim number As Double
             If Double.TryParse(value, number) Then
                 ' The % in the pattern multiplies by 100, so 0.12345 shows as 12.35% and 0.5 as
