@@ -72,7 +72,7 @@ Public Class clsAllGamesToHtml
         Dim onegame As New clsAllGamesRec
         Dim oldplayedgame As New clsGameRec
         Dim sFile As String = ""
-        Dim sw As StreamWriter
+        Dim sw As StreamWriter = Nothing
         Dim sb As New Text.StringBuilder
 
         Try
@@ -140,6 +140,7 @@ Public Class clsAllGamesToHtml
 
             Return sFile
         Catch ex As Exception
+            If sw IsNot Nothing Then sw.Close()
             Throw New Exception(System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.Name & "." & System.Reflection.MethodInfo.GetCurrentMethod.Name & "->" & ex.Message, ex)
         End Try
     End Function
