@@ -43,9 +43,12 @@ Public Class clsErrorHandler
             End If
             Return CInt(iNewID)
         Catch ex As Exception
-            ' clsDataAccess wraps its errors, so InnerException holds the underlying message.
+            ' clsDataAccess wraps its errors, so InnerException, where there is one, holds the
+            ' underlying message.
             ' After the warning the function returns 0.
-            notify.WarningNotification("Could not open database!->" & ex.InnerException.Message, "Missing Data Values")
+            Dim sMsg As String = ex.Message
+            If ex.InnerException IsNot Nothing Then sMsg = ex.InnerException.Message
+            notify.WarningNotification("Could not open database!->" & sMsg, "Missing Data Values")
         End Try
 
     End Function
