@@ -179,22 +179,25 @@ Public Class clsFieldResults
                     'Get the record from within the collection
                     Dim myResQuery = From myResTotals In colSumResTotals Where myResTotals.Player_ID = iPlayerID Select myResTotals
                     ' Each grouped row fills one period of that player's record and adds to the
-                    ' running period total. Period numbers outside 1 to 4 are ignored.
-                    Select Case iBreakNumber
-                        Case 1
-                            myResQuery(0).Break_1_Total = util.RdrIntField(rdr, "SumRes", 0)
-                            iBreak_1_Total = iBreak_1_Total + myResQuery(0).Break_1_Total
-                        Case 2
-                            myResQuery(0).Break_2_Total = util.RdrIntField(rdr, "SumRes", 0)
-                            iBreak_2_Total = iBreak_2_Total + myResQuery(0).Break_2_Total
-                        Case 3
-                            myResQuery(0).Break_3_Total = util.RdrIntField(rdr, "SumRes", 0)
-                            iBreak_3_Total = iBreak_3_Total + myResQuery(0).Break_3_Total
-                        Case 4
-                            myResQuery(0).Break_4_Total = util.RdrIntField(rdr, "SumRes", 0)
-                            iBreak_4_Total = iBreak_4_Total + myResQuery(0).Break_4_Total
-                    End Select
-                    myResQuery(0).EntityState = clsDirtyDog.EntityStateEnum.Unchanged
+                    ' running period total. Period numbers outside 1 to 4 are ignored, and so are
+                    ' rows of a player who is not available for this game.
+                    If myResQuery.Any() Then
+                        Select Case iBreakNumber
+                            Case 1
+                                myResQuery(0).Break_1_Total = util.RdrIntField(rdr, "SumRes", 0)
+                                iBreak_1_Total = iBreak_1_Total + myResQuery(0).Break_1_Total
+                            Case 2
+                                myResQuery(0).Break_2_Total = util.RdrIntField(rdr, "SumRes", 0)
+                                iBreak_2_Total = iBreak_2_Total + myResQuery(0).Break_2_Total
+                            Case 3
+                                myResQuery(0).Break_3_Total = util.RdrIntField(rdr, "SumRes", 0)
+                                iBreak_3_Total = iBreak_3_Total + myResQuery(0).Break_3_Total
+                            Case 4
+                                myResQuery(0).Break_4_Total = util.RdrIntField(rdr, "SumRes", 0)
+                                iBreak_4_Total = iBreak_4_Total + myResQuery(0).Break_4_Total
+                        End Select
+                        myResQuery(0).EntityState = clsDirtyDog.EntityStateEnum.Unchanged
+                    End If
                 Else
                     ' All opponent rows fold into one record. If several rows share a period, the
                     ' last one read for that period wins.
@@ -482,7 +485,7 @@ Public Class clsFieldResults
                 ' record is returned as newly constructed.
                 myResTotal.Player_ID = -1
                 myResTotal.Player_Name = ""
-                myResTotal.Result_Field_Value_ID = iFieldID
+                myResTotal.Field_ID = iFieldID
                 myResTotal.Season_ID = iSeasonID
 
                 Select Case iBreakNumber

@@ -360,6 +360,9 @@ Public Class GameJobsTests
         Dim other As clsGameRec = AddGame(mySeason.Season_ID, "United", New Date(2026, 4, 11))
         Dim iShots As Integer = AddField("Shots")
         SaveUnavailable(out.Game_ID, p(1))
+        ' a result stored for Ann before she was marked out must not break the game's stat list
+        Call New clsFieldResults().AddResults(New clsFieldResultsRec With {.Game_ID = out.Game_ID, .Player_ID = p(1).Player_ID,
+            .Field_ID = iShots, .Is_Our_Team = True, .Break_1_Total = 1})
 
         Dim unavail As New clsUnavailablePlayers
         Assert.Equal({"Bea", "Cat"}, unavail.GetAvailablePlayersForGame(mySeason.Season_ID, out.Game_ID, False).Select(Function(r) r.Player_Name))
