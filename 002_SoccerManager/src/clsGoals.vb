@@ -345,8 +345,8 @@ Public Class clsGoals
                 db.ExecSQL(sSQL, iAssists, dsAssists)
                 If iAssists > 0 Then
                     For iAssistRow As Integer = 0 To dsAssists.Tables(0).Rows.Count - 1
-                        ' This list carries Assist_ID values from the Assists rows.
-                        sAssistPlayerIDs &= If(sAssistPlayerIDs = "", "", ",") & util.DsIntField(dsAssists.Tables(0), iAssistRow, "Assist_ID", 0)
+                        ' This list carries Player_ID values from the Assists rows.
+                        sAssistPlayerIDs &= If(sAssistPlayerIDs = "", "", ",") & util.DsIntField(dsAssists.Tables(0), iAssistRow, "Player_ID", 0)
                         sAssists &= If(sAssists = "", "", ",") & util.DsStrField(dsAssists.Tables(0), iAssistRow, "Assist_Player_Name")
                     Next
                 End If
@@ -411,8 +411,8 @@ Public Class clsGoals
                 db.ExecSQL(sSQL, iAssists, dsAssists)
                 If iAssists > 0 Then
                     For iAssistRow As Integer = 0 To dsAssists.Tables(0).Rows.Count - 1
-                        ' This list carries Assist_ID values from the Assists rows.
-                        sAssistPlayerIDs &= If(sAssistPlayerIDs = "", "", ",") & util.DsIntField(dsAssists.Tables(0), iAssistRow, "Assist_ID", 0)
+                        ' This list carries Player_ID values from the Assists rows.
+                        sAssistPlayerIDs &= If(sAssistPlayerIDs = "", "", ",") & util.DsIntField(dsAssists.Tables(0), iAssistRow, "Player_ID", 0)
                         sAssists &= If(sAssists = "", "", ",") & util.DsStrField(dsAssists.Tables(0), iAssistRow, "Assist_Player_Name")
                     Next
                 End If
@@ -474,9 +474,10 @@ Public Class clsGoals
             ' Only the chosen side's goals are deleted.
             sSQL = "DELETE FROM Goals WHERE Game_ID = " & iGameID & " AND Is_Our_Team = " & util.BoolValue(bOurTeam)
             db.ExecSQL(sSQL, iRows)
-            ' Assists are removed for the whole game whichever side is passed. Our-team goals that
-            ' remain lose their assists.
-            sSQL = "DELETE FROM Assists WHERE Game_ID = " & iGameID
+            ' Assists are removed only for goals of the game that no longer exist, so goals that
+            ' remain keep their assists.
+            sSQL = "DELETE FROM Assists WHERE Game_ID = " & iGameID & _
+                " AND Goal_ID NOT IN (SELECT Goal_ID FROM Goals WHERE Game_ID = " & iGameID & ")"
             db.ExecSQL(sSQL, iRows)
         Catch ex As Exception
             Throw New Exception(System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.Name & "." & System.Reflection.MethodInfo.GetCurrentMethod.Name & "->" & ex.Message, ex)
@@ -929,8 +930,8 @@ Public Class clsGoals
                    "AS our_goals, " & _
                    "(SELECT SUM(Goals) FROM Goals WHERE Game_ID = Games.Game_ID AND Is_Our_Team = " & util.BoolValue(False) & ") " & _
                    "AS their_goals, " & _
-                   "IIf(our_goals>their_goals,1,0) AS won, " & _
-                   "IIf(our_goals<their_goals,1,0) AS lost, " & _
+                   "IIf(IIf(IsNull(our_goals),0,our_goals)>IIf(IsNull(their_goals),0,their_goals),1,0) AS won, " & _
+                   "IIf(IIf(IsNull(our_goals),0,our_goals)<IIf(IsNull(their_goals),0,their_goals),1,0) AS lost, " & _
                    "IIf(our_goals=their_goals,1,0) AS tied " & _
                    "FROM Games WHERE Season_ID= " & iSeasonID & " ORDER BY Game_ID"
             db.ExecSQL(sSQL, iRows, ds)
@@ -953,8 +954,8 @@ Public Class clsGoals
                    "AS our_goals, " & _
                    "(SELECT SUM(Goals) FROM Goals WHERE Game_ID = Games.Game_ID AND Is_Our_Team = " & util.BoolValue(False) & ") " & _
                    "AS their_goals, " & _
-                   "IIf(our_goals>their_goals,1,0) AS won, " & _
-                   "IIf(our_goals<their_goals,1,0) AS lost, " & _
+                   "IIf(IIf(IsNull(our_goals),0,our_goals)>IIf(IsNull(their_goals),0,their_goals),1,0) AS won, " & _
+                   "IIf(IIf(IsNull(our_goals),0,our_goals)<IIf(IsNull(their_goals),0,their_goals),1,0) AS lost, " & _
                    "IIf(our_goals=their_goals,1,0) AS tied " & _
                    "FROM Games, Seasons " & _
                    "WHERE Team_ID = " & iTeamID & " AND Games.Season_ID = Seasons.Season_ID ORDER BY Game_ID"
