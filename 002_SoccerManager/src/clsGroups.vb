@@ -124,6 +124,7 @@ Public Class clsGroups
                 With myGroup
                     .Group_ID = util.DsIntField(ds.Tables(0), 0, "Group_ID")
                     .Group_Name = util.DsStrField(ds.Tables(0), 0, "Group_Name")
+                    .EntityState = clsDirtyDog.EntityStateEnum.Unchanged
                 End With
             End If
 
