@@ -45,7 +45,7 @@ Public Class clsHtmlCalendar
             io.WriteLine(AddHtmlStyles())
             io.WriteLine("<body>")
         Catch ex As Exception
-
+            Throw New Exception(MethodBase.GetCurrentMethod().DeclaringType.Name & "." & MethodBase.GetCurrentMethod().Name & "->" & ex.Message(), ex)
         End Try
     End Sub
 
@@ -65,7 +65,7 @@ Public Class clsHtmlCalendar
             io.Close()
             io.Dispose()
         Catch ex As Exception
-
+            Throw New Exception(MethodBase.GetCurrentMethod().DeclaringType.Name & "." & MethodBase.GetCurrentMethod().Name & "->" & ex.Message(), ex)
         End Try
     End Sub
 
@@ -440,9 +440,9 @@ Public Class clsHtmlCalendar
                         str = str & "<tr><td><br/>"
                         str = str & "</td></tr>"
                     End If
+                    str = str & "</table>"
                 End If
 
-                str = str & "</table>"
                 str = str & "</TD>"
 
                 SetSmallDateText = str
