@@ -152,11 +152,15 @@ Public Class clsOutputRpt
             ' grid top is 146 px.
             iLineOffset = iFontHeightPixels + 1.6
             ' Line up grid to make it like a textblock
+            ' Move to the next page if the grid doesn't fit on this one
+            If iLineNum + myGrid.RowDefinitions.Count * 2 > iLinesPerPage Then
+                AddPage()
+            End If
             FixedPage.SetLeft(myGrid, 7.199999999999999)
             FixedPage.SetTop(myGrid, iLineOffset * iLineNum)
             myFixedPage.Children.Add(myGrid)
-            ' Each grid row counts as two text rows. No page break is made here, so an overflow is
-            ' only caught by the next OutputParagraph.
+            ' Each grid row counts as two text rows. A grid that doesn't fit on the current page
+            ' starts on a new page.
             iLineNum += myGrid.RowDefinitions.Count * 2
         Catch ex As Exception
             Throw New System.Exception(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message, ex)
@@ -195,8 +199,7 @@ Public Class clsOutputRpt
     Sub OutputTitlePg(ByVal myTitlePg As clsRptParagraph)
         Try
             OutputParagraph(myTitlePg)
-            InitializePage()            ' Go to the second page of the report to start output
-            iPageNum += 1               ' Start the page counter
+            AddPage()                   ' Attach the title page, count it and go to the second page to start output
         Catch ex As Exception
             Throw New System.Exception(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message, ex)
         End Try
@@ -310,10 +313,10 @@ Public Class clsOutputRpt
     '* PURPOSE: Prints a report to the printer specified by the path and name passed in.  This method prints landscape.
     '******************************************************************************************************************************
     Sub PrintToNamedPrinter(ByVal sPrinterName As String)
+        Dim locPrintServer As LocalPrintServer = Nothing        ' To print locally
+        Dim prntServer As PrintServer = Nothing                 ' To print to a network printer
+        Dim prntQueue As PrintQueue = Nothing
         Try
-            Dim locPrintServer As LocalPrintServer                  ' To print locally
-            Dim prntServer As PrintServer                           ' To print to a network printer
-            Dim prntQueue As PrintQueue = Nothing
             Dim xpsDocWriter As XpsDocumentWriter                   ' To print to the printer
             Dim prntTicket As PrintTicket
             Dim sPrntServer As String = ""
@@ -323,7 +326,7 @@ Public Class clsOutputRpt
             If InStr(sPrinterName, "\\") > 0 Then
                 sPrntServer = Left(sPrinterName, sPrinterName.LastIndexOf("\"))
                 prntServer = New PrintServer(sPrntServer)
-                prntQueue = prntServer.GetPrintQueue(sPrinterName)
+                prntQueue = prntServer.GetPrintQueue(sPrinterName.Substring(sPrinterName.LastIndexOf("\") + 1))
             Else
                 locPrintServer = New LocalPrintServer
                 prntQueue = locPrintServer.GetPrintQueue(sPrinterName)
@@ -341,6 +344,10 @@ Public Class clsOutputRpt
             End If
         Catch ex As Exception
             Throw New System.Exception(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message, ex)
+        Finally
+            If prntQueue IsNot Nothing Then prntQueue.Dispose()
+            If prntServer IsNot Nothing Then prntServer.Dispose()
+            If locPrintServer IsNot Nothing Then locPrintServer.Dispose()
         End Try
 
     End Sub
