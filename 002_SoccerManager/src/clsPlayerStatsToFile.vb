@@ -114,6 +114,7 @@ Public Class clsPlayerStatsToFile
     '   NOTE: This function is no longer being used, Fri Aug 2, 2013
     '******************************************************************
     Public Function OutputStatsToHtml2(myTeam As clsTeamRec, myPlayer As clsPlayerRec) As String
+        Dim objWriter As System.IO.StreamWriter = Nothing
         Try
             Dim season As New clsSeasons
             Dim seasons As New ObservableCollection(Of clsSeasonRec)
@@ -133,7 +134,7 @@ Public Class clsPlayerStatsToFile
             ' Create output file
             '***********************
             sFile = "player_" + myPlayer.Player_Full_Name.Replace(" ", "_") + ".html"
-            Dim objWriter As New System.IO.StreamWriter(sOutDir + "\" + sFile)
+            objWriter = New System.IO.StreamWriter(sOutDir + "\" + sFile)
 
             '***********************
             ' Output the html header
@@ -260,6 +261,7 @@ Public Class clsPlayerStatsToFile
             Return sFile
 
         Catch ex As Exception
+            If objWriter IsNot Nothing Then objWriter.Close()
             Throw New Exception("clsSeasonToFile.OutputSeasonToHtml->" + ex.Message, ex)
 
         End Try
@@ -273,6 +275,7 @@ Public Class clsPlayerStatsToFile
     '   Output: filename of the html file to view
     '******************************************************************
     Public Function OutputStatsToHtml(myTeam As clsTeamRec, myPlayer As clsPlayerRec) As String
+        Dim objWriter As System.IO.StreamWriter = Nothing
         Try
             ' This local season is a clsSeasonType and hides the class field of the same name,
             ' which is a clsSeasons.
@@ -287,7 +290,7 @@ Public Class clsPlayerStatsToFile
             sFile = "player_" + myPlayer.Player_Full_Name.Replace(" ", "_") + ".html"
             ' Output_Directory must be set before this call, since the name is joined to it with a
             ' backslash. The StreamWriter creates the file or overwrites one of the same name.
-            Dim objWriter As New System.IO.StreamWriter(sOutDir + "\" + sFile)
+            objWriter = New System.IO.StreamWriter(sOutDir + "\" + sFile)
 
             '***********************
             ' Output the html header
@@ -360,6 +363,7 @@ Public Class clsPlayerStatsToFile
             Return sFile
 
         Catch ex As Exception
+            If objWriter IsNot Nothing Then objWriter.Close()
             Throw New Exception("clsSeasonToFile.OutputSeasonToHtml->" + ex.Message, ex)
 
         End Try
@@ -681,7 +685,7 @@ Public Class clsPlayerStatsToFile
             For Each l In lstIndex
                 ' HtmlFile is a bare file name, so the link is relative and works while the index
                 ' and player pages stay in one directory.
-                objWriter.WriteLine("<tr><td><a href='" + l.HtmlFile + "'>" + l.SeasonName + "</a></td></tr>")
+                objWriter.WriteLine("<tr><td><a href='" + l.HtmlFile.Replace("'", "&#39;") + "'>" + l.SeasonName + "</a></td></tr>")
             Next
 
             objWriter.WriteLine("</table>")
