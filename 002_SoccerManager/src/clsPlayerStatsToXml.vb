@@ -62,6 +62,7 @@ Public Class clsPlayerStatsToXml
 
             'clear out any previously created node
             allPlyrNode = New System.Xml.Linq.XElement("Players")
+            CreateFile()
 
             'put the season types into the node
             oSeasonTypes = oSeasonType.GetSeasonTypesForTeam(myTeam.Team_ID)
