@@ -65,15 +65,17 @@ Public Class clsPracticeRec
             Return dtPracticeDate
         End Get
         Set(value As Date)
-            dtPracticeDate = value
-            ' A record still in the Added state stays Added so it is not reported as Modified
-            ' before it is first saved.
-            If (Me.EntityState = EntityStateEnum.Added) Then
-                DataStateChanged(EntityStateEnum.Added, "Practice_Date")
-            Else
-                DataStateChanged(EntityStateEnum.Modified, "Practice_Date")
+            If (dtPracticeDate <> value) Then
+                dtPracticeDate = value
+                ' A record still in the Added state stays Added so it is not reported as Modified
+                ' before it is first saved.
+                If (Me.EntityState = EntityStateEnum.Added) Then
+                    DataStateChanged(EntityStateEnum.Added, "Practice_Date")
+                Else
+                    DataStateChanged(EntityStateEnum.Modified, "Practice_Date")
+                End If
+                Me.RowHeaderPropChange()
             End If
-            Me.RowHeaderPropChange()
         End Set
     End Property
 
