@@ -229,9 +229,9 @@ Public Class clsAllGamesToHtml
                 End If
 
                 ' The opponent links to the season page named after Season_Name with spaces turned
-                ' into underscores, at the anchor given by Game_ID. For example, season "Spring
-                ' League" and game 42 give "Spring_League.html#42".
-                sb.AppendLine("<td class='" & sBackGround & "'>&nbsp;&nbsp;&nbsp;</td><td>" & game.Game_Number & "</td><td>" & game.GameDateStr & "</td><td><a href='" & game.Season_Name.Replace(" ", "_") & ".html#" & game.Game_ID & "'>" & game.Played_Against & "</td><td>" & game.Our_Goals & "</td><td>" & game.Their_Goals & "</td><td>" & game.Season_Name & "</td>")
+                ' into underscores and apostrophes dropped, at the anchor given by Game_ID. For
+                ' example, season "Spring League" and game 42 give "Spring_League.html#42".
+                sb.AppendLine("<td class='" & sBackGround & "'>&nbsp;&nbsp;&nbsp;</td><td>" & game.Game_Number & "</td><td>" & game.GameDateStr & "</td><td><a href='" & game.Season_Name.Replace(" ", "_").Replace("'", "") & ".html#" & game.Game_ID & "'>" & game.Played_Against & "</td><td>" & game.Our_Goals & "</td><td>" & game.Their_Goals & "</td><td>" & game.Season_Name & "</td>")
                 sb.AppendLine("</tr>")
             Next
             sb.AppendLine("</tr>")

@@ -73,6 +73,7 @@ Public Class clsSeasonToFile
     ''' <returns>index information for the html file that was created for the season</returns>
     ''' <remarks></remarks>
     Public Function OutputSeasonToHtml(iSeasonID As Integer) As clsIndexOutput
+        Dim sWriteFile As System.IO.StreamWriter = Nothing
         Try
             Dim seasonFileName As String = ""
             Dim Win As Integer = 0
@@ -80,7 +81,6 @@ Public Class clsSeasonToFile
             Dim Tied As Integer = 0
             Dim iOurGoals As Integer = 0
             Dim iTheirGoals As Integer = 0
-            Dim sWriteFile As System.IO.StreamWriter
             Dim sGoalResults As New System.Text.StringBuilder
             Dim sAssists As New System.Text.StringBuilder
             Dim sGoalsByBreak As New Text.StringBuilder
@@ -92,8 +92,8 @@ Public Class clsSeasonToFile
             ' stay first.
             mySeason = season.GetSeasonForSeasonID(iSeasonID)
             ' The index links to this name through HtmlFile. Example: "Spring League" becomes
-            ' "Spring_League.html".
-            seasonFileName = mySeason.Season_Name.Replace(" ", "_") & ".html"
+            ' "Spring_League.html". Apostrophes are dropped, as the links are single-quoted.
+            seasonFileName = mySeason.Season_Name.Replace(" ", "_").Replace("'", "") & ".html"
             myTeam = team.GetTeam(mySeason.Team_ID)
             ' An existing file with this name is overwritten.
             sWriteFile = New IO.StreamWriter(sOutDir & "\" & seasonFileName)
@@ -176,6 +176,7 @@ Public Class clsSeasonToFile
 
             Return indexOut
         Catch ex As Exception
+            If sWriteFile IsNot Nothing Then sWriteFile.Dispose()
             Throw New Exception(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message, ex)
         End Try
     End Function
@@ -622,8 +623,8 @@ Public Class clsSeasonToFile
         ' Reads mySeason.Team_Name, so a season must have been output through this instance first.
         ' Otherwise mySeason is Nothing and the call fails. Season links are relative, so
         ' index.html must share the output directory with the season pages.
+        Dim sWriteFile As System.IO.StreamWriter = Nothing
         Try
-            Dim sWriteFile As System.IO.StreamWriter
             Dim foIndexOutput As New clsIndexOutput
             Dim iTotalWon As Integer = 0
             Dim iTotalLost As Integer = 0
@@ -725,6 +726,7 @@ Public Class clsSeasonToFile
             sWriteFile.Close()
             sWriteFile.Dispose()
         Catch ex As Exception
+            If sWriteFile IsNot Nothing Then sWriteFile.Dispose()
             Throw New Exception(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message, ex)
         End Try
     End Sub
@@ -736,15 +738,15 @@ Public Class clsSeasonToFile
     ''' <returns>name of the html file containing the practice information</returns>
     ''' <remarks></remarks>
     Public Function OutputSeasonPracticesToHtml(iSeasonID As Integer) As String
+        Dim sWriteFile As System.IO.StreamWriter = Nothing
         Try
             Dim seasonFileName As String = ""
-            Dim sWriteFile As System.IO.StreamWriter
             Dim sPracPlans As New System.Text.StringBuilder
             Dim sPracFreq As New System.Text.StringBuilder
 
             mySeason = season.GetSeasonForSeasonID(iSeasonID)
             ' This also replaces mySeason and myTeam for any helper called later.
-            seasonFileName = mySeason.Season_Name.Replace(" ", "_") & "_practices.html"
+            seasonFileName = mySeason.Season_Name.Replace(" ", "_").Replace("'", "") & "_practices.html"
             myTeam = team.GetTeam(mySeason.Team_ID)
             sWriteFile = New IO.StreamWriter(sOutDir & "\" & seasonFileName)
             sWriteFile.WriteLine("<html>")
@@ -772,6 +774,7 @@ Public Class clsSeasonToFile
             Return seasonFileName
 
         Catch ex As Exception
+            If sWriteFile IsNot Nothing Then sWriteFile.Dispose()
             Throw New Exception(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message, ex)
         End Try
     End Function
@@ -960,14 +963,14 @@ Public Class clsSeasonToFile
     ''' can then leave the index cell blank.
     ''' </summary>
     Public Function OutputSeasonStandingsToHtml(iSeasonID As Integer) As String
+        Dim sWriteFile As System.IO.StreamWriter = Nothing
         Try
             Dim seasonFileName As String = ""
-            Dim sWriteFile As System.IO.StreamWriter
             Dim sStandings As New System.Text.StringBuilder
 
             If standing.StandingsExistForSeason(iSeasonID) = False Then Return ""
             mySeason = season.GetSeasonForSeasonID(iSeasonID)
-            seasonFileName = mySeason.Season_Name.Replace(" ", "_") & "_standings.html"
+            seasonFileName = mySeason.Season_Name.Replace(" ", "_").Replace("'", "") & "_standings.html"
             myTeam = team.GetTeam(mySeason.Team_ID)
             sWriteFile = New IO.StreamWriter(sOutDir & "\" & seasonFileName)
             sWriteFile.WriteLine("<html>")
@@ -989,6 +992,7 @@ Public Class clsSeasonToFile
 
             Return seasonFileName
         Catch ex As Exception
+            If sWriteFile IsNot Nothing Then sWriteFile.Dispose()
             Throw New Exception(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message, ex)
         End Try
     End Function
@@ -1050,7 +1054,7 @@ Public Class clsSeasonToFile
             Dim sOutDirName As String = Me.sOutDir & "\images\"
             ' The page uses the same name as the season page. It lives in the images subfolder, so
             ' the two files do not collide.
-            Dim sSeasonFileName As String = mySeason.Season_Name.Replace(" ", "_") & ".html"
+            Dim sSeasonFileName As String = mySeason.Season_Name.Replace(" ", "_").Replace("'", "") & ".html"
             Dim foundImage As Boolean = False
             Dim sImgCarDesign As New Text.StringBuilder
 
@@ -1080,14 +1084,14 @@ Public Class clsSeasonToFile
 
                 sImgCarDesign.AppendLine("<div class='carousel-inner' role='listbox'>")
                 For Each foundFile As String In My.Computer.FileSystem.GetFiles(sSeasonDirName)
-                    If idx = 0 Then
-                        sBuilder.AppendLine("<li data-target='#myCarousel' data-slide-to='" & idx & "' class='active'></li>")
-                    Else
-                        sBuilder.AppendLine("<li data-target='#myCarousel' data-slide-to='" & idx & "'></li>")
-                    End If
                     myFileInfo = My.Computer.FileSystem.GetFileInfo(foundFile)
                     ' Only .jpg files are copied and shown; the extension check ignores case.
                     If myFileInfo.Extension.ToLower = ".jpg" Then
+                        If idx = 0 Then
+                            sBuilder.AppendLine("<li data-target='#myCarousel' data-slide-to='" & idx & "' class='active'></li>")
+                        Else
+                            sBuilder.AppendLine("<li data-target='#myCarousel' data-slide-to='" & idx & "'></li>")
+                        End If
                         sCopyToFileName = myFileInfo.Name
                         sCopyToFileName = sCopyToFileName.Replace(" ", "_")
                         sCopyToFileName = sCopyToFileName.Replace("'", "")
@@ -1104,8 +1108,8 @@ Public Class clsSeasonToFile
                         sImgCarDesign.AppendLine("<img src='" & sCopyToFileName & "' alt='Season Picture' width='460' height='345'>")
                         sImgCarDesign.AppendLine("</div>")
                         foundImage = True
+                        idx += 1
                     End If
-                    idx += 1
                 Next
                 sBuilder.AppendLine("</ol>")
                 ' Slide markup is collected separately because the indicator list must be closed
