@@ -205,7 +205,14 @@ Public Class clsSeasons
                     util.NumberOrNull(mySeason.Break_Time) & ")"
             db.ExecSQL(strSQL, iResults)
 
-            If sSourcePic <> "" Then My.Computer.FileSystem.CopyFile(sSourcePic, util.ImageStore & mySeason.Season_Picture, True)
+            ' A failed picture copy is swallowed, so the inserted row still gets its ID.
+            If sSourcePic <> "" Then
+                Try
+                    My.Computer.FileSystem.CopyFile(sSourcePic, util.ImageStore & mySeason.Season_Picture, True)
+                Catch pex As Exception
+                    pex = Nothing
+                End Try
+            End If
 
             ' The new ID is read back as the highest Season_ID and written into mySeason together
             ' with an Unchanged state, so the caller's record matches the stored row.
@@ -242,7 +249,7 @@ Public Class clsSeasons
                         "WHERE Season_ID = " & mySeason.Season_ID
 
             db.ExecSQL(strSQL, iResults)
-            ' Unlike AddSeason, a failed picture copy is swallowed here. The database update has
+            ' As in AddSeason, a failed picture copy is swallowed here. The database update has
             ' already run and stands either way.
             If sSourcePic <> "" Then
                 Try

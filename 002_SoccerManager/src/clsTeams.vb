@@ -183,9 +183,12 @@ Public Class clsTeams
 
             If sSourcePic <> "" Then
                 ' The picture is stored under the Team_Picture file name inside the image store,
-                ' overwriting any file of that name. A copy failure here is rethrown after the
-                ' insert has already run.
-                My.Computer.FileSystem.CopyFile(sSourcePic, util.ImageStore() & myTeam.Team_Picture, True)
+                ' overwriting any file of that name. A copy failure here is ignored, so the
+                ' inserted row still gets its ID and counts as added.
+                Try
+                    My.Computer.FileSystem.CopyFile(sSourcePic, util.ImageStore() & myTeam.Team_Picture, True)
+                Catch ex As Exception
+                End Try
             End If
 
             'Get newly added team ID and place into TeamID field
