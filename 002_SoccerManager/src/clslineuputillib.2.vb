@@ -14,8 +14,6 @@ Public Class clsLineupUtilLib
             lstTeams = myteam.GetTeamsAll
             'clear cbTeams
             cbTeams.Items.Clear()
-            'set default selected value of cbTeams to 1
-            cbTeams.SelectedValue = 1
             'iterate through each team to fill cbTeams
             For Each team In lstTeams
                 ' SelectedValuePath and DisplayMemberPath below name these anonymous-type
@@ -24,6 +22,8 @@ Public Class clsLineupUtilLib
             Next
             cbTeams.SelectedValuePath = "Key"
             cbTeams.DisplayMemberPath = "Value"
+            'set default selected value of cbTeams to 1
+            cbTeams.SelectedValue = 1
         Catch ex As Exception
             ' Prefix the class and method name and keep the original exception as InnerException,
             ' so the caller's message shows the call path.
