@@ -147,7 +147,7 @@ Public Class ctrlGoalScored
             ' With ValueMemberPath set, SelectedValue holds the checked players' names as one
             ' delimited string, which the assist label shows and the record stores.
             lstAssistNames.ValueMemberPath = "Player_Name"
-            lstAssistNames.SelectedMemberPath = "Player_ID"
+            lstAssistNames.SelectedMemberPath = Nothing
             lstAssistNames.SetBinding(CheckListBox.ItemsSourceProperty, bndLst2)
 
         Catch ex As Exception
