@@ -454,6 +454,7 @@ Public Class ctrlLineups
             ResetGrid()     'clear out everything on the display
             'if there is a lineup already in the database, get it from there
             If myPlayerPositions.GetPlayerPositionsForGameAndBreak(myGame.Game_ID, iBreakNum).Count > 0 Then
+                SetupScheme()       'lays out the selected scheme's blocks in case the selection does not change
                 GetExistingLineup(True)
             Else
                 ' With no saved lineup, the blocks of the scheme already selected are laid out
