@@ -141,6 +141,7 @@ Partial Public Class ctrlPeriodGraph
         Try
 
             Dim myRectangle As New Rectangle
+            myRectangle.Height = GetGoalHeight(iGoalNumber)
             Dim myColor As SolidColorBrush
             myColor = If(bIsOurGoal, OurGoalColor, TheirGoalColor)
 
@@ -166,7 +167,6 @@ Partial Public Class ctrlPeriodGraph
             myTimeLabel.Content = iGoalTime
             myGraphCanvas.Children.Add(myTimeLabel)
 
-            myRectangle.Height = GetGoalHeight(iGoalNumber)
             myRectangle.Width = 20
             myRectangle.Stroke = myColor
             myRectangle.Fill = myColor
@@ -193,7 +193,7 @@ Partial Public Class ctrlPeriodGraph
             Canvas.SetBottom(myTimeLabel, myRectangle.Height / 2)
 
         Catch ex As Exception
-
+            Throw New Exception(Reflection.MethodInfo.GetCurrentMethod().DeclaringType.Name & "." & Reflection.MethodInfo.GetCurrentMethod().Name & "->" & ex.Message, ex)
         End Try
 
     End Sub
