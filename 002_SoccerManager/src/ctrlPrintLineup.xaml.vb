@@ -45,7 +45,7 @@ Public Class ctrlPrintLineup
             GetExistingLineup()
 
         Catch ex As Exception
-
+            System.Windows.MessageBox.Show(ex.Message)
         End Try
 
     End Sub
