@@ -292,7 +292,12 @@ Public Class wndAddFormation
         Catch ex As Exception
             'Put in for initialization of form.  Sometimes, the FillSchemeComboBox with
             'default binging to ObservableCollection(Of clsSchemeRec) results in a Null object
-            'being accessed - occurs on initialization of form only.  We'll trap and ignore this error.
+            'being accessed - occurs on initialization of form only.  We'll trap this error and
+            'clear the slots so none from a previous scheme remain.
+            ClearPositionsOnGrid()
+            If Not hashPositions Is Nothing Then
+                hashPositions.Clear()
+            End If
         End Try
     End Sub
 
