@@ -139,16 +139,24 @@ Public Class wndAddGame
             If txtOpponent.Text.Trim <> "" And txtGameNum.Text.Trim <> "" Then
                 If bIsInsert Then
                     bGameSaved = game.AddGame(myGame)
-                    ' After the first insert later saves update, and lineup, availability and
-                    ' Create Another become available.
-                    bIsInsert = False
-                    cmdSetLineup.IsEnabled = True
-                    cmdPlyrAvail.IsEnabled = True
-                    cmdCreateAnother.Visibility = System.Windows.Visibility.Visible
-                    DisplayMsg("Game Inserted!", True)
+                    If bGameSaved Then
+                        ' After the first insert later saves update, and lineup, availability and
+                        ' Create Another become available.
+                        bIsInsert = False
+                        cmdSetLineup.IsEnabled = True
+                        cmdPlyrAvail.IsEnabled = True
+                        cmdCreateAnother.Visibility = System.Windows.Visibility.Visible
+                        DisplayMsg("Game Inserted!", True)
+                    Else
+                        DisplayMsg("Game Not Inserted.", False)
+                    End If
                 Else
                     bGameSaved = game.UpdateGame(myGame)
-                    DisplayMsg("Game Updated!", True)
+                    If bGameSaved Then
+                        DisplayMsg("Game Updated!", True)
+                    Else
+                        DisplayMsg("Game Not Updated.", False)
+                    End If
                 End If
             Else
                 notify.WarningNotification("Must enter a game number and an opponent.", "Missing Data Values")
@@ -240,7 +248,14 @@ Public Class wndAddGame
         Try
             CreateNewGame()
         Catch ex As Exception
-            Exit Sub
+            Dim ERR As New clsErrorHandler
+            Dim strMsg As String = _
+                Reflection.MethodInfo.GetCurrentMethod().DeclaringType.Name & _
+                "." & _
+                Reflection.MethodInfo.GetCurrentMethod().Name & _
+                "->" & _
+                ex.Message
+            notify.ErrorNotification("Could not create game.", strMsg, ERR.InsertError(strMsg), "Program Error")
         End Try
     End Sub
 
@@ -271,11 +286,12 @@ Public Class wndAddGame
     Private Sub CreateNewGame()
         Try
 
+            Dim newGame As New clsGameRec
+            newGame.Season_ID = mySeason.Season_ID
+            newGame.Game_Number = game.GetNextGameNumberForSeasonID(mySeason.Season_ID)
+            newGame.Game_Date = Today
             bIsInsert = True
-            myGame = New clsGameRec
-            myGame.Season_ID = mySeason.Season_ID
-            myGame.Game_Number = game.GetNextGameNumberForSeasonID(mySeason.Season_ID)
-            myGame.Game_Date = Today
+            myGame = newGame
             ' Lineup and availability need a saved game, so they stay disabled until Save inserts
             ' it.
             cmdPlyrAvail.IsEnabled = False
