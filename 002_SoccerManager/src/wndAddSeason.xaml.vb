@@ -288,12 +288,12 @@ Public Class wndAddSeason
                         bSeasonSaved = True
                     End If
                 End If
+                ' Cleared after every save attempt that has the required values, so a later save
+                ' without browsing is not treated as a new picture.
+                sImageName = ""
             Else
                 notify.WarningNotification("Must have a season name and number of players.", "Missing Data Values")
             End If
-            ' Cleared after every save attempt, so a later save without browsing is not treated as
-            ' a new picture.
-            sImageName = ""
         Catch ex As Exception
             ' Save errors are only shown to the user and are not passed to clsErrorHandler.
             MsgBox(ex.Message)
