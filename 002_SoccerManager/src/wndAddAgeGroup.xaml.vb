@@ -262,7 +262,7 @@ Public Class wndAddAgeGroup
         Try
 
             Dim objSelectedRecord As New clsAgeGroupRec
-            objSelectedRecord = CType(dgAgeGroups.SelectedItem, Global.SoccerManager.clsAgeGroupRec)
+            objSelectedRecord = CType(e.Row.Item, Global.SoccerManager.clsAgeGroupRec)
             ' The state is set only while the record is not already dirty, so a record that is
             ' already dirty keeps its existing state.
             If objSelectedRecord.IsDirty = False Then
@@ -283,7 +283,7 @@ Public Class wndAddAgeGroup
         Try
 
             Dim objSelectedRecord As clsAgeGroupRec
-            objSelectedRecord = CType(dgAgeGroups.SelectedItem, Global.SoccerManager.clsAgeGroupRec)
+            objSelectedRecord = CType(e.Row.Item, Global.SoccerManager.clsAgeGroupRec)
             objSelectedRecord.RowHeaderPropChange()
 
         Catch ex As Exception

@@ -211,7 +211,7 @@ Public Class wndAddPositionGroup
 
             Dim recWorking As New clsGroupRec
 
-            recWorking = CType(dgGroups.SelectedItem, clsGroupRec)
+            recWorking = CType(e.Row.Item, clsGroupRec)
 
             ' Only a row not yet dirty is flagged, so an already dirty row keeps its existing
             ' state.

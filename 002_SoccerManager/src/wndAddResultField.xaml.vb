@@ -467,8 +467,8 @@ Partial Public Class wndAddResultField
 
             Dim recResults As New clsResultFieldsRec
 
-            ' get the datagrid’s selected item
-            recResults = DirectCast(dgOurFields.SelectedItem, clsResultFieldsRec)
+            ' get the edited row
+            recResults = DirectCast(e.Row.Item, clsResultFieldsRec)
 
             ' if this is existing record, mark as modified
             If Not recResults.IsDirty Then
@@ -646,8 +646,8 @@ Partial Public Class wndAddResultField
 
             Dim recResults As New clsResultFieldsRec
 
-            ' get the datagrid’s selected item
-            recResults = DirectCast(dgTheirFields.SelectedItem, clsResultFieldsRec)
+            ' get the edited row
+            recResults = DirectCast(e.Row.Item, clsResultFieldsRec)
 
             ' if this is existing record, mark as modified
             If Not recResults.IsDirty Then

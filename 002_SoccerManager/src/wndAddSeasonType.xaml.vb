@@ -190,9 +190,9 @@ Public Class wndAddSeasonType
         Try
             Dim dgEdit As New clsSeasonTypeRec()
 
-            dgEdit = dgTypes.SelectedItem
+            dgEdit = e.Row.Item
             ' Only the first edit on a clean row sets Modified and refreshes the row header. The
-            ' row edited is the selected one, not the one in the event args.
+            ' row edited is the one in the event args.
             If dgEdit.IsDirty = False Then
                 dgEdit.EntityState = clsDirtyDog.EntityStateEnum.Modified
                 dgEdit.RowHeaderPropChange()

@@ -109,8 +109,8 @@ Public Class wndEditAllPlayers
 
     Private Sub dgPlayers_CellEditEnding(sender As System.Object, e As System.Windows.Controls.DataGridCellEditEndingEventArgs) Handles dgPlayers.CellEditEnding
         Try
-            ' The selected item is taken as the row being edited.
-            Dim mdr As clsPlayerRec = dgPlayers.SelectedItem
+            ' The row in the event args is the one being edited.
+            Dim mdr As clsPlayerRec = e.Row.Item
             ' Rows that are already dirty are not flagged again.
             If mdr.IsDirty = False Then
                 mdr.EntityState = clsDirtyDog.EntityStateEnum.Modified

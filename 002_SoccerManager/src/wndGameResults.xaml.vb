@@ -623,14 +623,14 @@ Public Class wndGameResults
             ' The current mode decides what the grid holds: goal totals when the type is -1, field
             ' results otherwise.
             If iOurStatType = -1 Then
-                Dim plyrGoal As clsPlayerGoalTotals = dgPlyrResults.SelectedItem
+                Dim plyrGoal As clsPlayerGoalTotals = e.Row.Item
 
                 If Not plyrGoal.IsDirty Then
                     plyrGoal.EntityState = clsDirtyDog.EntityStateEnum.Modified
                     plyrGoal.RowHeaderPropChange()
                 End If
             Else
-                Dim plyrStats As clsFieldResultsRec = dgPlyrResults.SelectedItem
+                Dim plyrStats As clsFieldResultsRec = e.Row.Item
                 If Not plyrStats.IsDirty Then
                     plyrStats.EntityState = clsDirtyDog.EntityStateEnum.Modified
                     plyrStats.RowHeaderPropChange()
@@ -642,13 +642,13 @@ Public Class wndGameResults
     Private Sub dgOppResults_CellEditEnding(ByVal sender As System.Object, ByVal e As System.Windows.Controls.DataGridCellEditEndingEventArgs) Handles dgOppResults.CellEditEnding
         Try
             If iTheirStatType = -1 Then
-                Dim plyrGoal As clsPlayerGoalTotals = dgOppResults.SelectedItem
+                Dim plyrGoal As clsPlayerGoalTotals = e.Row.Item
                 If Not plyrGoal.IsDirty Then
                     plyrGoal.EntityState = clsDirtyDog.EntityStateEnum.Modified
                     plyrGoal.RowHeaderPropChange()
                 End If
             Else
-                Dim plyrStats As clsFieldResultsRec = dgOppResults.SelectedItem
+                Dim plyrStats As clsFieldResultsRec = e.Row.Item
                 If Not plyrStats.IsDirty Then
                     plyrStats.EntityState = clsDirtyDog.EntityStateEnum.Modified
                     plyrStats.RowHeaderPropChange()
