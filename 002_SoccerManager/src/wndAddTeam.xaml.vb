@@ -29,7 +29,14 @@ Public Class wndAddTeam
             If bOrderChanged Then
                 ' This runs before the unsaved-records prompt, so the new order is written to the
                 ' database even when that prompt cancels the close.
-                SaveTeamSortOrder()
+                Try
+                    SaveTeamSortOrder()
+                Catch exSort As Exception
+                    Dim oErrs As New clsErrorHandler
+                    Dim sMsg As String
+                    sMsg = Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & Reflection.MethodBase.GetCurrentMethod().Name & "->" & exSort.Message
+                    notify.ErrorNotification("Could not save team order.", sMsg, oErrs.InsertError(sMsg), "Program Error")
+                End Try
             End If
 
             ' - if the user tries to close the window and doesn't want to exit when there
@@ -144,15 +151,19 @@ Public Class wndAddTeam
                     newRec.Season_Name = Now.Year & " Season"
                     newRec.Max_Players_On_Field = 11
                     newRec.Number_Of_Breaks = 2
-                    sea.AddSeason(newRec, "")
+                    Dim bSeasonAdded As Boolean = sea.AddSeason(newRec, "")
 
-                    sMsg &= " - Temp Season Added (" & newRec.Season_Name & ")!"
-                    DisplayMsg(sMsg, True)
+                    If bSeasonAdded Then
+                        sMsg &= " - Temp Season Added (" & newRec.Season_Name & ")!"
+                    Else
+                        sMsg &= " - Temp Season Could Not Be Added!"
+                    End If
+                    DisplayMsg(sMsg, bSeasonAdded)
 
                     ' - enable adding season to team
                     cmdAddSeason.Visibility = Windows.Visibility.Visible
 
-                    If notify.QuestionNotification("A New Team was Added! " & vbCrLf & _
+                    If bSeasonAdded AndAlso notify.QuestionNotification("A New Team was Added! " & vbCrLf & _
                                                    "A Season was added for the new team. Edit the season?", "Continue?") Then
                         Dim ws As New wndAddSeason
                         ws.Season_Record = newRec
