@@ -157,11 +157,13 @@ namespace SoccerManagerBackup
                 {
                     MyWpfExtension.Computer.FileSystem.DeleteFile(this.sBackupFile);
                 }
-                ZipFile file = new ZipFile(this.sBackupFile);
-                // AddDirectory stores the entries relative to this folder, so a restore later
-                // extracts them back underneath the same folder.
-                file.AddDirectory(this.ImageStore());
-                file.Save();
+                using (ZipFile file = new ZipFile(this.sBackupFile))
+                {
+                    // AddDirectory stores the entries relative to this folder, so a restore later
+                    // extracts them back underneath the same folder.
+                    file.AddDirectory(this.ImageStore());
+                    file.Save();
+                }
             }
             catch (Exception exception)
             {

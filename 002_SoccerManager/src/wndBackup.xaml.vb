@@ -304,11 +304,12 @@ Public Class wndBackup
             If My.Computer.FileSystem.FileExists(sBackupFile) Then My.Computer.FileSystem.DeleteFile(sBackupFile)
 
             'create the zipper
-            Dim zipArchive As New ZipFile(sBackupFile)
+            Using zipArchive As New ZipFile(sBackupFile)
 
-            'create a zip file
-            zipArchive.AddDirectory(util.ImageStore())
-            zipArchive.Save()
+                'create a zip file
+                zipArchive.AddDirectory(util.ImageStore())
+                zipArchive.Save()
+            End Using
 
         Catch ex As Exception
             Throw New Exception(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message, ex)
