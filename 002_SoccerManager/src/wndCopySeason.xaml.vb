@@ -57,7 +57,8 @@ Public Class wndCopySeason
             Call myutil.FillSeasonsComboBox(cbSeasons, cbTeams.SelectedValue)
         Catch ex As Exception
             Dim myerr As New clsErrorHandler
-            notify.ErrorNotification("Problem with selection.", myerr.InsertError("frmCopySeason.cbTeams_SelectedIndexChanged->" & ex.Message), "", "Program Error")
+            Dim sMsg As String = "frmCopySeason.cbTeams_SelectedIndexChanged->" & ex.Message
+            notify.ErrorNotification("Problem with selection.", sMsg, myerr.InsertError(sMsg), "Program Error")
         End Try
 
     End Sub
@@ -102,7 +103,8 @@ Public Class wndCopySeason
 
         Catch ex As Exception
             Dim myerr As New clsErrorHandler
-            notify.ErrorNotification("Could not copy season.", myerr.InsertError("frmCopySeason.cmdCopySeason_Click->" & ex.Message), "", "Program Error")
+            Dim sMsg As String = "frmCopySeason.cmdCopySeason_Click->" & ex.Message
+            notify.ErrorNotification("Could not copy season.", sMsg, myerr.InsertError(sMsg), "Program Error")
         End Try
 
     End Sub
