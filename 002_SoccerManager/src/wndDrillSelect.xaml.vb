@@ -276,7 +276,11 @@ Public Class wndDrillSelect
                 drillSelected = dgDrills.SelectedItem
                 ' The window stays open after raising the event. Listeners receive the drill name
                 ' and the Drill text.
-                RaiseEvent DrillSelected(drillSelected.Drill_Name, drillSelected.Drill)
+                If drillSelected Is Nothing Then
+                    notify.WarningNotification("Please select a drill.", "Invalid Selection")
+                Else
+                    RaiseEvent DrillSelected(drillSelected.Drill_Name, drillSelected.Drill)
+                End If
             Else
                 ' bIsDrillSelectable defaults to True; callers set it False through
                 ' IsDrillSelectable to make the window input-only.
@@ -306,7 +310,9 @@ Public Class wndDrillSelect
             If notify.QuestionNotification("Delete this Drill?", "Continue?") Then
                 Dim drillDelete As clsDrillRec = dgDrills.SelectedItem
 
-                If drill.DeleteDrill(drillDelete.Drill_ID) Then
+                If drillDelete Is Nothing Then
+                    notify.WarningNotification("Please select a drill.", "Invalid Selection")
+                ElseIf drill.DeleteDrill(drillDelete.Drill_ID) Then
                     DisplayMsg("Drill Deleted!", True)
                     ' Reloads only the grid, so the type and age selections stay in place.
                     FillDataGrid()
