@@ -282,6 +282,7 @@ Public Class wndGameResults
                     If myStats.Count > 0 Then
                         If notify.QuestionNotification("Saved entered stats?", "Continue?") Then
                             SaveOurStats()
+                            bGameSaved = True
                         End If
                     End If
                 End If
@@ -333,6 +334,7 @@ Public Class wndGameResults
                     If myStats.Count > 0 Then
                         If notify.QuestionNotification("Saved entered stats?", "Continue?") Then
                             SaveTheirStats()
+                            bGameSaved = True
                         End If
                     End If
                 End If
@@ -514,10 +516,18 @@ Public Class wndGameResults
             For Each goal In theirGoals
                 goals.AddGoals(goal)
             Next
-            ' Rebinding reloads both lists from storage, so the rows come back without the edited
-            ' state.
-            BindPlyrGoalsToGrid()
-            BindOppGoalsToDataGrid()
+            ' Both lists are reloaded from storage, so the rows come back without the edited
+            ' state. A grid is rebound only while it shows goals.
+            If iOurStatType = -1 Then
+                BindPlyrGoalsToGrid()
+            Else
+                lstPlayerGoals = goals.GetGoalsForGame(myGame.Season_ID, myGame.Game_ID, True)
+            End If
+            If iTheirStatType = -1 Then
+                BindOppGoalsToDataGrid()
+            Else
+                lstOpponentGoals = goals.GetGoalsForGame(myGame.Season_ID, myGame.Game_ID, False)
+            End If
             ' The score is counted from what was stored, not summed from the grid.
             myGame.Our_Goals = goals.GetGoalCountForGame(myGame.Game_ID, True)
             myGame.Their_Goals = goals.GetGoalCountForGame(myGame.Game_ID, False)
@@ -545,7 +555,7 @@ Public Class wndGameResults
         Try
             ' Only rows for the selected field on our side are replaced; other stat types for this
             ' game are left as they are.
-            results.DeleteResultForGameAndFieldID(myGame.Game_ID, cbOurStatTypes.SelectedValue, True)
+            results.DeleteResultForGameAndFieldID(myGame.Game_ID, iOurStatType, True)
             ' As with goals, rows totalling 0 are dropped rather than saved.
             Dim newStat = From myStats In lstPlayerStats
                           Where myStats.All_Break_Total > 0 Select myStats
@@ -575,7 +585,7 @@ Public Class wndGameResults
     Private Sub SaveTheirStats()
         Try
             ' The False flag limits the delete to the opponent's rows for the selected field.
-            results.DeleteResultForGameAndFieldID(myGame.Game_ID, cbTheirStatTypes.SelectedValue, False)
+            results.DeleteResultForGameAndFieldID(myGame.Game_ID, iTheirStatType, False)
             Dim newStat = From myStats In lstOpponentStats
                           Where myStats.All_Break_Total > 0 Select myStats
             For Each stats In newStat
