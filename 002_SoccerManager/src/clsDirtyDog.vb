@@ -63,6 +63,7 @@ Implements INotifyPropertyChanged.PropertyChanged
             Return Me.EntityState <> EntityStateEnum.Unchanged
         End Get
         Set(ByVal value As Boolean)
+            Me.EntityState = If(value, EntityStateEnum.Modified, EntityStateEnum.Unchanged)
         End Set
     End Property
 #End Region

@@ -280,6 +280,8 @@ Partial Public Class wndGameResults2
                 ' The list view shows the same objects held in lstGoalResults, so removing by
                 ' reference finds the goal.
                 lstGoalResults.Remove(CType(lstTeamResults.SelectedItem, clsGoalResults))
+                myGame.IsDirty = True
+                myGame.RowHeaderPropChange()
             End If
             BindResultsGrid()
 
