@@ -341,7 +341,7 @@ Public Class wndLineups
                     End If
                     dtblPlayerGroups.Rows(i)(sGroupName) = preVal
                     defaultOutsVal = util.DsIntField(dtblPlayerGroups, i, sOutText, mySeason.Number_Of_Breaks)
-                    If defaultOutsVal <= mySeason.Number_Of_Breaks Then
+                    If defaultOutsVal < mySeason.Number_Of_Breaks Then
                         defaultOutsVal = defaultOutsVal + 1
                     End If
                     dtblPlayerGroups.Rows(i)(sOutText) = defaultOutsVal
