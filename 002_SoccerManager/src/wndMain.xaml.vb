@@ -607,6 +607,7 @@ Public Class wndMain
                                    ByVal e As System.ComponentModel.DoWorkEventArgs) _
                                         Handles bckgrndGetPlyrStats.DoWork
         Dim setupPlyrGridDel As New SetupPlyrDataGridCallback(AddressOf SetupPlyrDataGrid)
+        e.Result = iOurStatField
         ' The columns must exist before the rows are bound, so this call is made first and waits
         ' for the UI thread.
         dgPlyrResults.Dispatcher.Invoke(setupPlyrGridDel)
@@ -670,7 +671,7 @@ Public Class wndMain
             ' lstGames must already hold the current season's games. ProcessCompleted calls this
             ' only after a load, and that load includes games except when the games flag was
             ' preset.
-            If lstGames.Count > 0 Then
+            If lstGames IsNot Nothing AndAlso lstGames.Count > 0 Then
                 ' Average goals per game, formatted with one decimal. For example, 17 goals over 6
                 ' games is 2.833, shown as "2.8". With no games, 0 is shown instead of dividing.
                 lblAvgGoalsFor.Content = Format((iOurGoals / lstGames.Count), "##.#")
@@ -698,8 +699,12 @@ Public Class wndMain
                 notify.ErrorNotification("Error retrieving player stats.", e.Error.Message _
                                           , objError.InsertError(e.Error.Message), "Program Error")
             End If
-            bPlyrStatsRetrieved = True
-            ProcessCompleted()
+            If e.Error Is Nothing AndAlso CInt(e.Result) <> iOurStatField Then
+                bckgrndGetPlyrStats.RunWorkerAsync()
+            Else
+                bPlyrStatsRetrieved = True
+                ProcessCompleted()
+            End If
         Catch ex As Exception
             Dim objError As New clsErrorHandler
             Dim sRoutine As String = _
@@ -735,6 +740,7 @@ Public Class wndMain
                                    ByVal e As System.ComponentModel.DoWorkEventArgs) _
                                         Handles bckgrndGetOppStats.DoWork
         Dim setupOppGridDel As New SetupOppDataGridCallback(AddressOf SetupOppDataGrid)
+        e.Result = iTheirStatField
         dgOppResults.Dispatcher.Invoke(setupOppGridDel, mySeason.Season_ID)
         If iTheirStatField = -1 Then
             Dim bindOppStatsDel As New SetBindOppStatsCallback(AddressOf BindOppGoalsToDataGrid)
@@ -789,10 +795,10 @@ Public Class wndMain
                                                 ByVal e As System.Windows.Controls.SelectionChangedEventArgs)
 
         Try
-            If bWindowLoaded Then
+            If bWindowLoaded AndAlso cbOurStatTypes.SelectedValue IsNot Nothing Then
                 ' SelectedValue is the Field_ID of the chosen row (SelectedValuePath). While the
-                ' list is being rebuilt it can be Nothing, which converts to 0, the Assists ID. A
-                ' change made while the worker is busy starts no new run.
+                ' list is being rebuilt it can be Nothing, and that interim value is skipped. A
+                ' change made while the worker is busy is loaded when that run completes.
                 iOurStatField = cbOurStatTypes.SelectedValue
                 If Not bckgrndGetPlyrStats.IsBusy Then
                     bckgrndGetPlyrStats.RunWorkerAsync()
@@ -810,9 +816,9 @@ Public Class wndMain
     Private Sub cbTheirStatTypes_SelectionChanged(ByVal sender As System.Object, _
                                                   ByVal e As System.Windows.Controls.SelectionChangedEventArgs)
         Try
-            If bWindowLoaded Then
+            If bWindowLoaded AndAlso cbTheirStatTypes.SelectedValue IsNot Nothing Then
                 ' SelectedValue is the chosen Field_ID. A change made while the opponent worker is
-                ' busy starts no new run.
+                ' busy is loaded when that run completes.
                 iTheirStatField = cbTheirStatTypes.SelectedValue
                 If Not bckgrndGetOppStats.IsBusy Then
                     bckgrndGetOppStats.RunWorkerAsync()
@@ -830,7 +836,7 @@ Public Class wndMain
     Private Sub SetOppGoalCountText()
         Try
             lblGoalsAgainst.Content = iTheirGoals
-            If lstGames.Count > 0 Then
+            If lstGames IsNot Nothing AndAlso lstGames.Count > 0 Then
                 ' Goals against per game. For example, 9 over 6 games is 1.5. With no games, 0 is
                 ' shown.
                 lblAvgGoalsAgainst.Content = Format((iTheirGoals / lstGames.Count), "##.#")
@@ -858,8 +864,12 @@ Public Class wndMain
                 notify.ErrorNotification("Error retrieving opponent stats.", e.Error.Message _
                                           , objError.InsertError(e.Error.Message), "Program Error")
             End If
-            bOppStatsRetrieved = True
-            ProcessCompleted()
+            If e.Error Is Nothing AndAlso CInt(e.Result) <> iTheirStatField Then
+                bckgrndGetOppStats.RunWorkerAsync()
+            Else
+                bOppStatsRetrieved = True
+                ProcessCompleted()
+            End If
         Catch ex As Exception
             Dim objError As New clsErrorHandler
             Dim sRoutine As String = _
