@@ -31,14 +31,17 @@ Class wndPhotoViewer
             season = New clsSeasons
             util = New clsUtilityLib
 
-            'Fill team/season menu.
-
-            FillTeamSeasonMenu()
             ' Clicks on generated MenuItems bubble up to the Menu, and OriginalSource is the
             ' MenuItem actually clicked.
             mnuSeasonSel.AddHandler(MenuItem.ClickEvent, New RoutedEventHandler(AddressOf SeasonMenuItem_Click))
-        Catch ex As Exception
 
+            'Fill team/season menu.
+
+            FillTeamSeasonMenu()
+        Catch ex As Exception
+            Dim oErr As New clsErrorHandler
+            Dim sCurrentProcedure As String = System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message
+            notify.ErrorNotification("Error loading teams and seasons.", sCurrentProcedure, oErr.InsertError(sCurrentProcedure), "Program Error")
         End Try
 
     End Sub
@@ -65,6 +68,9 @@ Class wndPhotoViewer
             sCurrentFolder = util.ImageStore() & "\" & mySeason.Team_Name & "\" & mySeason.Season_Name
             Me.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New System.Threading.ThreadStart(AddressOf Me.Refresh))
         Catch ex As Exception
+            Dim oErr As New clsErrorHandler
+            Dim sCurrentProcedure As String = System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message
+            notify.ErrorNotification("Error loading season photos.", sCurrentProcedure, oErr.InsertError(sCurrentProcedure), "Program Error")
         End Try
     End Sub
     Private Sub FillTeamSeasonMenu()
@@ -233,6 +239,7 @@ Class wndPhotoViewer
             Try
 
                 File.Delete(path)
+                pictureBox.Items.Remove(pictureBox.SelectedItem)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Cannot Delete File", MessageBoxButton.OK, MessageBoxImage.Error)
 
@@ -309,15 +316,18 @@ Class wndPhotoViewer
     End Sub
 
     Private Sub ResizeAndCopy(ByVal sSrc As String, ByVal sDest As String, ByVal percentResize As Double)
+        Dim oImage As System.Drawing.Bitmap = Nothing
+        Dim newImage As System.Drawing.Bitmap = Nothing
+        Dim g As System.Drawing.Graphics = Nothing
         Try
-            Dim oImage As New System.Drawing.Bitmap(sSrc)
+            oImage = New System.Drawing.Bitmap(sSrc)
             ' percentResize is the fraction removed. Width 4000 with percentResize 0.75 gives 4000
             ' - 3000 = 1000. The Double is rounded into an Integer with banker's rounding, so 333
             ' - 166.5 = 166.5 becomes 166.
             Dim nWidth As Integer = oImage.Width - oImage.Width * percentResize
             Dim nHeight As Integer = oImage.Height - oImage.Height * percentResize
-            Dim newImage As System.Drawing.Bitmap = New System.Drawing.Bitmap(nWidth, nHeight)
-            Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(newImage)
+            newImage = New System.Drawing.Bitmap(nWidth, nHeight)
+            g = System.Drawing.Graphics.FromImage(newImage)
             g.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
             g.DrawImage(oImage, New System.Drawing.Rectangle(0, 0, nWidth, nHeight), _
                             New System.Drawing.Rectangle(0, 0, oImage.Width, oImage.Height), _
@@ -335,6 +345,10 @@ Class wndPhotoViewer
             Throw New Exception(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & _
                                     System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message, ex)
 
+        Finally
+            If g IsNot Nothing Then g.Dispose()
+            If oImage IsNot Nothing Then oImage.Dispose()
+            If newImage IsNot Nothing Then newImage.Dispose()
         End Try
     End Sub
 
