@@ -64,6 +64,17 @@ Public Class clsUtilityLib
     End Function
 
     ''' <summary>
+    ''' Quotes a CSV field when it holds a comma, quote or line break, doubling any quotes.
+    ''' </summary>
+    Public Function CsvField(ByVal sValue As String) As String
+        If sValue Is Nothing Then Return ""
+        If sValue.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then
+            Return """" + sValue.Replace("""", """""") + """"
+        End If
+        Return sValue
+    End Function
+
+    ''' <summary>
     ''' NULL for empty text, else the text, quoted when bAddQuotes and with its apostrophes
     ''' doubled when bEscape.
     ''' </summary>

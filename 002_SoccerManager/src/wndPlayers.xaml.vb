@@ -116,11 +116,12 @@ Partial Public Class wndPlayers
 
     Private Sub FillPlayersDataGrid()
         Try
-            ' Any load error leaves the grid empty without a message.
+            ' Any load error is passed up to the caller to be reported.
             lstPlayers = player.GetPlayersForSeasonID(mySeason.Season_ID, False)
             BindToDataGrid()
         Catch ex As Exception
-            'do nothing--may be due to user closing window too quick
+            Throw New Exception(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name + "." +
+                                System.Reflection.MethodBase.GetCurrentMethod.Name + "->" + ex.Message, ex)
         End Try
     End Sub
 
@@ -503,8 +504,8 @@ Partial Public Class wndPlayers
                 'Go row by row with info
                 For Each rec As clsPlayerRec In lstPlayers
                     ' A player with no number shows "-1" in the Jersey # column.
-                    csvLine = rec.Uniform_Number + "," + rec.Player_Full_Name + "," + rec.Parent1 + "," + rec.Parent2 +
-                        "," + rec.Phone1 + "," + rec.Phone2 + "," + rec.Email
+                    csvLine = util.CsvField(rec.Uniform_Number) + "," + util.CsvField(rec.Player_Full_Name) + "," + util.CsvField(rec.Parent1) + "," + util.CsvField(rec.Parent2) +
+                        "," + util.CsvField(rec.Phone1) + "," + util.CsvField(rec.Phone2) + "," + util.CsvField(rec.Email)
                     memory.AppendLine(csvLine)
                 Next
 
