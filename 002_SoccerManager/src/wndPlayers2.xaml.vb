@@ -27,6 +27,7 @@ Public Class wndPlayers2
     ''' </summary>
     Private WithEvents PrintDocument1 As New System.Drawing.Printing.PrintDocument
     Private PrintPreviewDialog1 As New System.Windows.Forms.PrintPreviewDialog
+    Private iPrintIndex As Integer = 0
 
     Private Sub wndPlayers_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         Try
@@ -112,13 +113,14 @@ Public Class wndPlayers2
     End Sub
 
     ''' <summary>
-    ''' Errors are swallowed here, so on failure the grid keeps whatever list it had before.
+    ''' Errors are passed up to the caller, which reports them.
     ''' </summary>
     Private Sub FillPlayersDataGrid()
         Try
             Me.lstPlayers = player.GetPlayersForSeasonID(Me.mySeason.Season_ID, False)
             Call BindToDataGrid()
         Catch ex As Exception
+            Throw New Exception(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name + "." + System.Reflection.MethodBase.GetCurrentMethod().Name + "->" + ex.Message, ex)
         End Try
 
     End Sub
@@ -384,6 +386,7 @@ Public Class wndPlayers2
             ' Printer graphics default to hundredths of an inch. The rules drawn out to x=1000
             ' span 10 inches, which needs a landscape page.
             PrintDocument1.DefaultPageSettings.Landscape = True
+            iPrintIndex = 0
             PrintPreviewDialog1.Document = PrintDocument1
             PrintPreviewDialog1.ShowDialog()
 
@@ -397,7 +400,7 @@ Public Class wndPlayers2
     End Sub
 
     ''' <summary>
-    ''' This draws the whole roster on a single page, since HasMorePages is never set. Each player
+    ''' This draws the roster over as many pages as needed, continuing from iPrintIndex. Each player
     ''' takes three row heights: two for the text and one after the separator line.
     ''' </summary>
     Private Sub PrintDocument1_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) _
@@ -439,7 +442,13 @@ Public Class wndPlayers2
 
             iYValue += iRowHeight * 1
 
-            For Each plyr As clsPlayerRec In lstPlayers
+            For i As Integer = iPrintIndex To lstPlayers.Count - 1
+                Dim plyr As clsPlayerRec = lstPlayers(i)
+                If i > iPrintIndex AndAlso iYValue + (iRowHeight * 3) > e.MarginBounds.Bottom Then
+                    iPrintIndex = i
+                    e.HasMorePages = True
+                    Exit Sub
+                End If
                 e.Graphics.DrawString(plyr.Player_Full_Name, printFont, System.Drawing.Brushes.Black, iNameXVal, iYValue)
                 ' Parents are joined with " & " only when Parent2 is present, for example "Ann &
                 ' Bob" or just "Ann".
@@ -454,10 +463,12 @@ Public Class wndPlayers2
 
                 iYValue += iRowHeight * 1
             Next
+            iPrintIndex = 0
 
         Catch ex As Exception
             Dim myError = New clsErrorHandler
 
+            iPrintIndex = 0
             Me.notify.ErrorNotification("Could not print.", CStr(myError.InsertError("frmAddPlayers.PrintDocument1_PrintPage->" + ex.Message)), "", "Program Error")
 
         End Try
@@ -514,7 +525,7 @@ Public Class wndPlayers2
                 strLine = "Jersey #,Player,Parent1,Parent2,Phone1,Phone2,Email"
                 sb.AppendLine(strLine)
                 For Each plyr In Me.lstPlayers
-                    strLine = plyr.Uniform_Number + "," + plyr.Player_Full_Name + "," + plyr.Parent1 + "," + plyr.Parent2 + "," + plyr.Phone1 + "," + plyr.Phone2 + "," + plyr.Email
+                    strLine = util.CsvField(plyr.Uniform_Number) + "," + util.CsvField(plyr.Player_Full_Name) + "," + util.CsvField(plyr.Parent1) + "," + util.CsvField(plyr.Parent2) + "," + util.CsvField(plyr.Phone1) + "," + util.CsvField(plyr.Phone2) + "," + util.CsvField(plyr.Email)
                     sb.AppendLine(strLine)
                 Next
                 s = My.Computer.FileSystem.OpenTextFileWriter(SaveFileDialog1.FileName, False)
