@@ -292,13 +292,15 @@ Public Class wndPracticeDocs
         Try
             Dim rec As New clsPracticeDocRec
             ' The action uses the grid's selected row, not the row whose button was clicked. With
-            ' no selection the exception is swallowed and nothing happens.
+            ' no selection, or a missing file, the error is reported to the user.
             rec = dgDocs.SelectedItem
             ' The stored File_Location is added to util.PracticeDocLoc. Process.Start opens the
             ' file in its associated program.
             Process.Start(util.PracticeDocLoc & rec.File_Location)
         Catch ex As Exception
-            'do nothing
+            Dim errObj As New clsErrorHandler
+            Dim strError As String = Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodInfo.GetCurrentMethod().Name & "->" & ex.Message
+            notify.ErrorNotification("Could not open document.", strError, errObj.InsertError(strError), "Program Error")
         End Try
     End Sub
 
@@ -313,6 +315,11 @@ Public Class wndPracticeDocs
             Dim rec As New clsPracticeDocRec
             rec = dgDocs.SelectedItem
 
+            If rec Is Nothing Then
+                DisplayMsg("No Document Selected!", False)
+                Exit Sub
+            End If
+
             ' The record is deleted and the grid reloaded only after the user confirms.
             If notify.QuestionNotification("Do you want to delete this document?", "Continue?") = True Then
                 If docs.DeletePracticeDoc(rec) = True Then
@@ -324,7 +331,9 @@ Public Class wndPracticeDocs
                 FillDataGrid()
             End If
         Catch ex As Exception
-            'do nothing
+            Dim errObj As New clsErrorHandler
+            Dim strError As String = Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodInfo.GetCurrentMethod().Name & "->" & ex.Message
+            notify.ErrorNotification("Could not delete document.", strError, errObj.InsertError(strError), "Program Error")
         End Try
     End Sub
 
