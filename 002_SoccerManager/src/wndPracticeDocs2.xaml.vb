@@ -309,7 +309,9 @@ Public Class wndPracticeDocs2
             System.Diagnostics.Process.Start(util.PracticeDocLoc + docRec.File_Location)
 
         Catch ex As Exception
-
+            Dim errhand As New clsErrorHandler
+            Dim exMsg As String = System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.Name + "." + System.Reflection.MethodInfo.GetCurrentMethod.Name + "->" + ex.Message
+            notify.ErrorNotification("Could not open document.", exMsg, errhand.InsertError(exMsg), "Program Error")
         End Try
     End Sub
 
@@ -333,7 +335,9 @@ Public Class wndPracticeDocs2
             End If
 
         Catch ex As Exception
-
+            Dim errhand As New clsErrorHandler
+            Dim exMsg As String = System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.Name + "." + System.Reflection.MethodInfo.GetCurrentMethod.Name + "->" + ex.Message
+            notify.ErrorNotification("Could not delete document.", exMsg, errhand.InsertError(exMsg), "Program Error")
         End Try
     End Sub
 
@@ -503,6 +507,8 @@ Public Class wndPracticeDocs2
     Private Sub cmdNewDoc_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         'Show details window
         Try
+            dgDocs.SelectedIndex = -1
+            ClearAllFields()
             ShowDetailsWindow()
         Catch ex As Exception
 
