@@ -68,6 +68,8 @@ Public Class wndPrintLineups
                 ' Lays the grid out to the printable area of the chosen paper and orientation, so
                 ' PrintVisual prints it at page size rather than at its on-screen size.
                 ContentGrid.Measure(New System.Windows.Size(pDlg.PrintableAreaWidth, pDlg.PrintableAreaHeight))
+                ContentGrid.Arrange(New System.Windows.Rect(New System.Windows.Point(0, 0),
+                                    New System.Windows.Size(pDlg.PrintableAreaWidth, pDlg.PrintableAreaHeight)))
                 ContentGrid.UpdateLayout()
                 pDlg.PrintVisual(ContentGrid, "Lineups")
             End If
