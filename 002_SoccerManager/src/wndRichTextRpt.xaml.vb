@@ -74,7 +74,10 @@ Partial Public Class wndRichTextRpt
             ' Reassigned after EndReport so the viewer shows the finished report.
             txtContent.Document = rpt.Report_Document
         Catch ex As Exception
-
+            Dim ErrHandle As New clsErrorHandler
+            Dim strErr As String = Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name + "." + _
+        Reflection.MethodBase.GetCurrentMethod().Name + "->" + ex.Message
+            notify.ErrorNotification("Problem creating report.", strErr, CStr(ErrHandle.InsertError(strErr)), "Program Error")
         End Try
 
     End Sub
