@@ -347,11 +347,13 @@ Public Class wndRptAllGames
             'Reload the games
             Call CreateRpt()
         Catch ex As Exception
-            Throw New Exception(Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & _
-            "." & _
-            Reflection.MethodBase.GetCurrentMethod().Name & _
-            "->" & _
-            ex.Message, ex)
+            Dim myHandler As New clsErrorHandler
+            Dim myStackTrace As String = Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & _
+                                                   "." & _
+                                                   Reflection.MethodBase.GetCurrentMethod().Name & _
+                                                   "->" & _
+                                                   ex.Message
+            notify.ErrorNotification("Could not load games.", myStackTrace, myHandler.InsertError(myStackTrace), "Program Error")
         End Try
     End Sub
 
@@ -426,7 +428,13 @@ Public Class wndRptAllGames
             ' Refilters the stored list without querying seasons or games again.
             Call Me.BindData(Me.lstGameRecs)
         Catch ex As Exception
-
+            Dim myHandler As New clsErrorHandler
+            Dim myStackTrace As String = Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & _
+                                                   "." & _
+                                                   Reflection.MethodBase.GetCurrentMethod().Name & _
+                                                   "->" & _
+                                                   ex.Message
+            notify.ErrorNotification("Could not filter games.", myStackTrace, myHandler.InsertError(myStackTrace), "Program Error")
         End Try
     End Sub
 #End Region
