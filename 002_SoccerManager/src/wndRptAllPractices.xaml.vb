@@ -115,7 +115,9 @@ Public Class wndRptAllPractices
         Try
             BindData()
         Catch ex As Exception
-
+            Dim myError As New clsErrorHandler
+            Dim sError As String = System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name + "." + System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message
+            notify.ErrorNotification("Problem filtering practices.", sError, myError.InsertError(sError), "Program Error")
         End Try
     End Sub
 
