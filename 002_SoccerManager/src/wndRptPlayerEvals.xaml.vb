@@ -87,6 +87,11 @@ Public Class wndRptPlayerEvals
                 Call CreateRpt()
             End If
         Catch ex As Exception
+            'clear grid so the previous player's evaluations are not shown
+            dgEvals.DataContext = Nothing
+            Dim myerror As New clsErrorHandler
+            Dim eMsg As String = MethodInfo.GetCurrentMethod.DeclaringType.Name & "." & MethodInfo.GetCurrentMethod.Name & "->" & ex.Message
+            notify.ErrorNotification("Could not load player evaluations.", eMsg, myerror.InsertError(eMsg), "Program Error")
         End Try
     End Sub
 
