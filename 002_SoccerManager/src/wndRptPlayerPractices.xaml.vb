@@ -189,7 +189,7 @@ Partial Public Class wndRptPlayerPractices
     End Sub
 
     ''' <summary>
-    ''' Exceptions are dropped here, while the season-type handler rethrows them.
+    ''' Exceptions are reported here, as in the season-type handler.
     ''' </summary>
     Private Sub cbPlayers_SelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs)
         Try
@@ -198,7 +198,9 @@ Partial Public Class wndRptPlayerPractices
                 CreateRpt()
             End If
         Catch ex As Exception
-
+            Dim handler As New clsErrorHandler
+            Dim sFullErrDesc As String = Reflection.MethodInfo.GetCurrentMethod.DeclaringType.Name + "." + System.Reflection.MethodBase.GetCurrentMethod.Name + "->" + ex.Message
+            notify.ErrorNotification("Could not create report.", sFullErrDesc, handler.InsertError(sFullErrDesc), "Program Error")
         End Try
     End Sub
 
@@ -206,7 +208,9 @@ Partial Public Class wndRptPlayerPractices
         Try
             CreateRpt()
         Catch ex As Exception
-            Throw New Exception(Reflection.MethodInfo.GetCurrentMethod.DeclaringType.Name + "." + System.Reflection.MethodBase.GetCurrentMethod.Name + "->" + ex.Message, ex)
+            Dim handler As New clsErrorHandler
+            Dim sFullErrDesc As String = Reflection.MethodInfo.GetCurrentMethod.DeclaringType.Name + "." + System.Reflection.MethodBase.GetCurrentMethod.Name + "->" + ex.Message
+            notify.ErrorNotification("Could not create report.", sFullErrDesc, handler.InsertError(sFullErrDesc), "Program Error")
         End Try
     End Sub
 
