@@ -101,8 +101,8 @@ Public Class wndRptPlayerStats
         End Try
     End Sub
     ''' <summary>
-    ''' Any exception here is swallowed, so a failed reload leaves the previous chart and grid
-    ''' showing.
+    ''' Any exception here is swallowed, and a failed reload clears the chart and grid so no
+    ''' previous data stays showing.
     ''' </summary>
     Private Sub CreateChart()
         Try
@@ -159,6 +159,8 @@ Public Class wndRptPlayerStats
             dgPlayerResults.SetBinding(DataGrid.ItemsSourceProperty, SeasonBind)
         Catch ex As Exception
             'may have no results.  that can happen. no error.
+            myChart.DataContext = Nothing
+            dgPlayerResults.DataContext = Nothing
         End Try
     End Sub
     Private Sub SetupDataGrid()
