@@ -132,6 +132,7 @@ Partial Public Class wndRptScoreAnalysis
         Try
             If bWindowLoaded Then
                 GetSelectedSeasonTypes()
+                SetSeasonHeaderText()
 
                 ReportProgress.Visibility = Windows.Visibility.Visible
                 lstSeasonTypes.Visibility = Windows.Visibility.Visible
@@ -154,6 +155,7 @@ Partial Public Class wndRptScoreAnalysis
                 lstSeasonTypes.Visibility = Windows.Visibility.Collapsed
                 lblSeasonType.Visibility = Windows.Visibility.Collapsed
                 cbSeasons.IsEnabled = True
+                SetSeasonHeaderText()
                 CreateRpt()
             End If
         Catch ex As Exception
