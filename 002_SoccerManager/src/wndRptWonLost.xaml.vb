@@ -162,6 +162,7 @@ Public Class wndRptWonLost
     End Sub
 
     Private Sub CreateWonLostChartForTeam(ByVal iWon As Integer, ByVal iLost As Integer, ByVal iTied As Integer)
+        If Not chkTeamRpt.IsChecked Then Exit Sub
         SetSeasonHeaderText()
 
         ' The pie series uses ItemsSource="{Binding}", so it shows whatever collection is set
@@ -379,6 +380,9 @@ Public Class wndRptWonLost
             End If
 
         Catch ex As Exception
+            Dim myError As New clsErrorHandler
+            Dim sError As String = MethodBase.GetCurrentMethod.DeclaringType.Name + "." + MethodBase.GetCurrentMethod.Name + "->" + ex.Message
+            notify.ErrorNotification("Could not load season records.", sError, myError.InsertError(sError), "Program Error")
 
         End Try
     End Sub
