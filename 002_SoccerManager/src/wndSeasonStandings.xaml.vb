@@ -41,6 +41,14 @@ Public Class wndSeasonStandings
             DisplayMsg("Window Loaded!", True)
             txtTeamName.Focus()
         Catch ex As Exception
+            Dim myErr As New clsErrorHandler
+            Dim sMsg As String = System.Reflection.MethodInfo.GetCurrentMethod().DeclaringType.Name & "." & _
+                                 System.Reflection.MethodInfo.GetCurrentMethod().Name & _
+                                 "->" & ex.Message
+            notify.ErrorNotification("Problem loading season standings.", _
+                                     sMsg, _
+                                     myErr.InsertError(sMsg), _
+                                     "Program Error")
         End Try
     End Sub
 
