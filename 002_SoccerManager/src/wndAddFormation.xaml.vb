@@ -556,7 +556,8 @@ Public Class wndAddFormation
             End If
         Catch ex As Exception
             Dim errhdlr As New clsErrorHandler
-            notify.ErrorNotification("Could not save formation.", errhdlr.InsertError("frmAddScheme.cmdSave_Click->" & ex.Message), "", "Program Error")
+            Dim sMsg As String = "frmAddScheme.cmdSave_Click->" & ex.Message
+            notify.ErrorNotification("Could not save formation.", sMsg, errhdlr.InsertError(sMsg), "Program Error")
         End Try
     End Sub
 

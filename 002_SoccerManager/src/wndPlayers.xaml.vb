@@ -317,8 +317,8 @@ Partial Public Class wndPlayers
         Catch ex As Exception
             Dim err As New clsErrorHandler
 
-            notify.ErrorNotification("Could not remove player from team.",
-                err.InsertError("frmAddPlayers.cmdRemoveFromTeam_Click->" + ex.Message), "", "Program Error")
+            Dim sMsg As String = "frmAddPlayers.cmdRemoveFromTeam_Click->" + ex.Message
+            notify.ErrorNotification("Could not remove player from team.", sMsg, err.InsertError(sMsg), "Program Error")
         End Try
     End Sub
 
@@ -346,8 +346,8 @@ Partial Public Class wndPlayers
         Catch ex As Exception
             Dim err As New clsErrorHandler
 
-            notify.ErrorNotification("Could not add player to team.",
-                err.InsertError("frmAddPlayers.cmdAddToTeam_Click->" + ex.Message), "", "Program Error")
+            Dim sMsg As String = "frmAddPlayers.cmdAddToTeam_Click->" + ex.Message
+            notify.ErrorNotification("Could not add player to team.", sMsg, err.InsertError(sMsg), "Program Error")
         End Try
     End Sub
 
@@ -373,8 +373,8 @@ Partial Public Class wndPlayers
         Catch ex As Exception
             Dim err As New clsErrorHandler
 
-            notify.ErrorNotification("Could not print.",
-                err.InsertError("frmAddPlayers.cmdPrint_Click->" + ex.Message), "", "Program Error")
+            Dim sMsg As String = "frmAddPlayers.cmdPrint_Click->" + ex.Message
+            notify.ErrorNotification("Could not print.", sMsg, err.InsertError(sMsg), "Program Error")
         End Try
     End Sub
 
@@ -446,8 +446,8 @@ Partial Public Class wndPlayers
         Catch ex As Exception
             Dim err As New clsErrorHandler
 
-            notify.ErrorNotification("Could not print.",
-                err.InsertError("frmAddPlayers.PrintDocument1_PrintPage->" + ex.Message), "", "Program Error")
+            Dim sMsg As String = "frmAddPlayers.PrintDocument1_PrintPage->" + ex.Message
+            notify.ErrorNotification("Could not print.", sMsg, err.InsertError(sMsg), "Program Error")
         End Try
     End Sub
 
@@ -480,7 +480,8 @@ Partial Public Class wndPlayers
             End If
         Catch ex As Exception
             Dim err As New clsErrorHandler
-            notify.ErrorNotification("Cannot create list.", err.InsertError("wndPlayers.cmdEmailList_Click->" + ex.Message), "", "Program Error")
+            Dim sMsg As String = "wndPlayers.cmdEmailList_Click->" + ex.Message
+            notify.ErrorNotification("Cannot create list.", sMsg, err.InsertError(sMsg), "Program Error")
         End Try
     End Sub
 
@@ -517,7 +518,8 @@ Partial Public Class wndPlayers
             End If
         Catch ex As Exception
             Dim err As New clsErrorHandler
-            notify.ErrorNotification("Cannot create list.", err.InsertError("wndPlayers.cmdCsvFile_Click->" + ex.Message), "", "Program Error")
+            Dim sMsg As String = "wndPlayers.cmdCsvFile_Click->" + ex.Message
+            notify.ErrorNotification("Cannot create list.", sMsg, err.InsertError(sMsg), "Program Error")
         End Try
     End Sub
 

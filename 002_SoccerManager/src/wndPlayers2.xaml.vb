@@ -332,7 +332,8 @@ Public Class wndPlayers2
         Catch ex As Exception
             Dim myError As New clsErrorHandler
 
-            Me.notify.ErrorNotification("Could not remove player from team.", CStr(myError.InsertError("frmAddPlayers.cmdRemoveFromTeam_Click->" + ex.Message)), "", "Program Error")
+            Dim sMsg As String = "frmAddPlayers.cmdRemoveFromTeam_Click->" + ex.Message
+            Me.notify.ErrorNotification("Could not remove player from team.", sMsg, CStr(myError.InsertError(sMsg)), "Program Error")
 
         End Try
     End Sub
@@ -363,7 +364,8 @@ Public Class wndPlayers2
         Catch ex As Exception
             Dim myError As New clsErrorHandler
 
-            Me.notify.ErrorNotification("Could not add player to team.", CStr(myError.InsertError("frmAddPlayers.cmdAddToTeam_Click->" + ex.Message)), "", "Program Error")
+            Dim sMsg As String = "frmAddPlayers.cmdAddToTeam_Click->" + ex.Message
+            Me.notify.ErrorNotification("Could not add player to team.", sMsg, CStr(myError.InsertError(sMsg)), "Program Error")
 
         End Try
     End Sub
@@ -393,7 +395,8 @@ Public Class wndPlayers2
         Catch ex As Exception
             Dim myError = New clsErrorHandler
 
-            Me.notify.ErrorNotification("Could not print.", CStr(myError.InsertError("frmAddPlayers.cmdPrint_Click->" + ex.Message)), "", "Program Error")
+            Dim sMsg As String = "frmAddPlayers.cmdPrint_Click->" + ex.Message
+            Me.notify.ErrorNotification("Could not print.", sMsg, CStr(myError.InsertError(sMsg)), "Program Error")
 
         End Try
 
@@ -469,7 +472,8 @@ Public Class wndPlayers2
             Dim myError = New clsErrorHandler
 
             iPrintIndex = 0
-            Me.notify.ErrorNotification("Could not print.", CStr(myError.InsertError("frmAddPlayers.PrintDocument1_PrintPage->" + ex.Message)), "", "Program Error")
+            Dim sMsg As String = "frmAddPlayers.PrintDocument1_PrintPage->" + ex.Message
+            Me.notify.ErrorNotification("Could not print.", sMsg, CStr(myError.InsertError(sMsg)), "Program Error")
 
         End Try
 
@@ -503,7 +507,8 @@ Public Class wndPlayers2
 
         Catch ex As Exception
             Dim myError As New clsErrorHandler
-            Me.notify.ErrorNotification("Cannot create list.", CStr(myError.InsertError("wndPlayers.cmdEmailList_Click->" + ex.Message)), "", "Program Error")
+            Dim sMsg As String = "wndPlayers.cmdEmailList_Click->" + ex.Message
+            Me.notify.ErrorNotification("Cannot create list.", sMsg, CStr(myError.InsertError(sMsg)), "Program Error")
 
         End Try
     End Sub
@@ -538,7 +543,8 @@ Public Class wndPlayers2
 
         Catch ex As Exception
             Dim myError As New clsErrorHandler
-            Me.notify.ErrorNotification("Cannot create list.", CStr(myError.InsertError("wndPlayers.cmdCsvFile_Click->" + ex.Message)), "", "Program Error")
+            Dim sMsg As String = "wndPlayers.cmdCsvFile_Click->" + ex.Message
+            Me.notify.ErrorNotification("Cannot create list.", sMsg, CStr(myError.InsertError(sMsg)), "Program Error")
 
         End Try
     End Sub
