@@ -331,7 +331,9 @@ Public Class wndAddPractice
 
 
       Catch ex As Exception
-
+         Dim myError As clsErrorHandler = New clsErrorHandler
+         Dim sMsg As String = System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "->" & ex.Message
+         notify.ErrorNotification("Could not save attendance.", sMsg, myError.InsertError(sMsg), "Program Error")
       End Try
 
    End Sub
