@@ -320,6 +320,12 @@ Public Class wndAddPractice
          Dim player As clsPlayerRec
          Dim nCount As Integer = 0
 
+         ' A plan not yet saved has no ID to keep its absences under.
+         If myPractice.Practice_Plan_ID < 1 Then
+            notify.WarningNotification("Practice has not been saved! Save it before saving attendance.", "Can't Save")
+            Return
+         End If
+
          ' Replace all absences for this plan with the current selection. Selecting no one clears
          ' every absence record.
          practice.DeleteNoAttendanceRecords(myPractice.Practice_Plan_ID)
