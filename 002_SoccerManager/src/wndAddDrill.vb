@@ -132,6 +132,9 @@ Public Class wndAddDrill
             Else
                 If drill.UpdateDrill(myDrill) Then
                     Call DisplayMsg("Drill Successfully Updated!", True)
+                    ' A list reloaded above for a new type or age group lost its selection, so the
+                    ' saved IDs are selected again, as after an insert.
+                    Call GetDrillInfo()
                 End If
             End If
 
