@@ -340,6 +340,8 @@ Public Class wndDrillSelect
                                               e As System.Windows.Controls.SelectionChangedEventArgs)
 
         Try
+            ' The reload would drop unsaved edits, so the user is asked first, as on closing.
+            If AreThereRecordsNotSaved() Then Return
             ' A filter change reloads the grid, so any name search is dropped first and the button
             ' goes back to "Search".
             ClearSearch()
@@ -364,6 +366,7 @@ Public Class wndDrillSelect
                                              e As System.Windows.Controls.SelectionChangedEventArgs)
 
         Try
+            If AreThereRecordsNotSaved() Then Return
             ClearSearch()
             FillDataGrid()
 
