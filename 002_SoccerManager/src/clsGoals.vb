@@ -666,7 +666,8 @@ Public Class clsGoals
     ''' <summary>
     ''' Counts one assist per Assists row, grouped by the break of the goal it belongs to. The query
     ''' does not filter on team, so every assisting Player_ID must be among the seeded season
-    ''' players or the lookup below throws.
+    ''' players or the lookup below throws. Assists are kept for our goals only, so for the other
+    ''' team only the totals record is returned, at zero.
     ''' </summary>
     Public Function GetAssistsForSeason(ByVal iSeasonID As Integer, ByVal bIsOurTeam As Boolean) As ObservableCollection(Of clsPlayerGoalTotals)
         Dim sSQL As String
@@ -706,6 +707,7 @@ Public Class clsGoals
                    " ORDER BY Assists.Player_ID, Goals.Break_Number"
             myReader = db.ExecSQL_DR(sSQL)
             Do While myReader.Read
+                If Not bIsOurTeam Then Exit Do
                 iPlayerID = util.RdrIntField(myReader, "Player_ID", 0)
                 iBreakNum = util.RdrIntField(myReader, "Break_Number", 0)
                 'Find the correct Player, 

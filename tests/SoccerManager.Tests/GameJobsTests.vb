@@ -129,6 +129,7 @@ Public Class GameJobsTests
         Assert.Equal({"Ann 1", "Bea 1", " 2"}, ourGoals.Select(Function(r) r.Player_Name & " " & r.All_Break_Total))
         Assert.Equal(1, goals.GetGoalsForSeason(mySeason.Season_ID, False).Last().All_Break_Total)
         Assert.Equal({0, 1, 1}, goals.GetAssistsForSeason(mySeason.Season_ID, True).Select(Function(r) r.All_Break_Total))
+        Assert.Equal(0, goals.GetAssistsForSeason(mySeason.Season_ID, False).Single().All_Break_Total)
         Assert.Equal("Shots", New clsResultFields().GetResultFields(True, True).Single().Field_Name)
         Assert.Equal({3, 0, 3}, results.GetResultsForSeasonAndFieldID(mySeason.Season_ID, iShots, True).Select(Function(r) r.All_Break_Total))
         Assert.Equal(4, results.GetResultsForSeasonAndFieldID(mySeason.Season_ID, iShots, False).Single().Break_2_Total)
